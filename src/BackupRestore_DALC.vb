@@ -6,7 +6,7 @@
 Public Class BackupRestore_DALC
     Implements IDisposable
 
-    Private webex As WebtelException.WebtelException
+    Private webex As BrasatiaException.BrasatiaException
 #Region "Constructors "
     Public Sub New()
         ' Registers the organisation database under the DatabaseSetup.DBOrganisation name, the
@@ -56,7 +56,7 @@ Public Class BackupRestore_DALC
     ''' three inserts run in one transaction in that order, because the link row needs both new ids.
     ''' </summary>
     Public Function Insertassese(ByVal alist_Assessee As ArrayList, ByRef _
-                     webexeption As WebtelException.WebtelException) As Integer
+                     webexeption As BrasatiaException.BrasatiaException) As Integer
         Dim mdl_con As New ConClass(DatabaseSetup.DBOrganisation)
         Dim status As Boolean = True
         Dim AsseesseeId As Integer

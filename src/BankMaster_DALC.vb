@@ -4,7 +4,7 @@
 ''' </summary>
 Public Class BankMaster_DALC
     Implements IDisposable
-    Private webex As WebtelException.WebtelException
+    Private webex As BrasatiaException.BrasatiaException
     Private mdl_dbname As String
     Public Sub New(ByVal CompID As Integer)
         ConClass.CreateAccessConnection(DatabaseSetup.DBPath, "admin", _
@@ -18,7 +18,7 @@ Public Class BankMaster_DALC
     ''' not InsertTable's result.
     ''' </summary>
     Public Function Insert(ByVal alist_BankMaster As ArrayList, ByRef _
-                    Webexeption As WebtelException.WebtelException) As Boolean
+                    Webexeption As BrasatiaException.BrasatiaException) As Boolean
         Dim mdl_Con As New ConClass(mdl_dbname)
         Dim mdl_BankMaster As Entity.BankMaster
         Dim status As Boolean = True
@@ -111,7 +111,7 @@ Public Class BankMaster_DALC
     ''' only when a row was flagged and committed; an unknown id gives False.
     ''' </summary>
     Public Function Delete(ByVal id As Integer, ByVal CompId As Integer, _
-                    ByRef Webexeption As WebtelException.WebtelException) As Boolean
+                    ByRef Webexeption As BrasatiaException.BrasatiaException) As Boolean
         Dim mdl_con As New ConClass(mdl_dbname)
         Dim mdl_Cmd As OleDb.OleDbCommand
         Dim status As Boolean = True
@@ -147,7 +147,7 @@ Public Class BankMaster_DALC
 
     End Function
     Public Function Update(ByVal alist_BankMaster As ArrayList, ByVal CompId As Integer, ByRef _
-                        Webexeption As WebtelException.WebtelException) As Boolean
+                        Webexeption As BrasatiaException.BrasatiaException) As Boolean
 
         Dim mdl_con As New ConClass(mdl_dbname)
         Dim mdl_Cmd As OleDb.OleDbCommand

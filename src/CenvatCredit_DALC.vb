@@ -4,7 +4,7 @@
 ''' </summary>
 Public Class CenvatCredit_DALC
     Implements IDisposable
-    Private webex As WebtelException.WebtelException
+    Private webex As BrasatiaException.BrasatiaException
     Private mdl_dbname As String
     Public Sub New(ByVal CompID As Integer)
         ConClass.CreateAccessConnection(DatabaseSetup.DBPath, "admin", _
@@ -18,7 +18,7 @@ Public Class CenvatCredit_DALC
     ''' then decides commit or rollback.
     ''' </summary>
     Public Function Insert(ByVal alist_CenvatCredit As ArrayList, ByRef _
-                      Webexeption As WebtelException.WebtelException) As Boolean
+                      Webexeption As BrasatiaException.BrasatiaException) As Boolean
         Dim mdl_Con As New ConClass(mdl_dbname)
         Dim status As Boolean = True
         Dim mdl_CenvatCredit As Entity.CenvatCredit_BillDetailS
@@ -186,7 +186,7 @@ Public Class CenvatCredit_DALC
     ''' remove at least one row. A delete that removes nothing ends the chain before that, and the
     ''' Finally rolls everything back unless Message already read "Success".
     ''' </summary>
-    Public Function deleteCenvat(ByVal Cenvate_ID As Integer, ByRef Webexeption As WebtelException.WebtelException) As Double
+    Public Function deleteCenvat(ByVal Cenvate_ID As Integer, ByRef Webexeption As BrasatiaException.BrasatiaException) As Double
         Dim cmd As OleDb.OleDbCommand
         Dim status As Boolean = True
         Dim con As New ConClass(mdl_dbname)

@@ -4,7 +4,7 @@ Imports Entity
 ''' public method opens its own connection, and each write method runs inside its own transaction.
 ''' </summary>
 Public Class DetailEntry_DALC : Implements IDisposable
-    Private webex As WebtelException.WebtelException
+    Private webex As BrasatiaException.BrasatiaException
     Private mdl_dbname As String
     Public Sub New(ByVal CompID As Integer)
         ' The connection is registered once per instance. Every method then opens it again by the
@@ -17,7 +17,7 @@ Public Class DetailEntry_DALC : Implements IDisposable
     ''' AllHeadsData, ReceiptMaster, and then GrossAmt_BillDetail. Only the last Message value
     ''' decides commit or rollback.
     ''' </summary>
-    Public Function Insert(ByVal alist_DetailBillEntry As ArrayList, ByRef webexeption As WebtelException.WebtelException) As Boolean
+    Public Function Insert(ByVal alist_DetailBillEntry As ArrayList, ByRef webexeption As BrasatiaException.BrasatiaException) As Boolean
         Dim con As New ConClass(mdl_dbname)
         Dim objgrosamt_serviceprovided As GrAmt_ServiceProvied
         Dim returnvalue As Boolean
@@ -165,7 +165,7 @@ Public Class DetailEntry_DALC : Implements IDisposable
     ''' Deletes each entry's rows in the same order as Insert. An entry whose parent row deletes
     ''' nothing is skipped without setting Message.
     ''' </summary>
-    Public Function DeleteRec(ByVal alist_Delete As ArrayList, ByRef webexeption As WebtelException.WebtelException) As Boolean
+    Public Function DeleteRec(ByVal alist_Delete As ArrayList, ByRef webexeption As BrasatiaException.BrasatiaException) As Boolean
         Dim con As New ConClass(mdl_dbname)
         Dim objgrosamt_serviceprovided As GrAmt_ServiceProvied
         Dim returnvalue As Boolean
@@ -253,7 +253,7 @@ Public Class DetailEntry_DALC : Implements IDisposable
     ''' Saves ServiceDetail and AllHeadsData first, then AbatmentClaim with both of their new ids.
     ''' Commit follows the same last-Message rule as Insert.
     ''' </summary>
-    Public Function InsertAbatment(ByVal alist_AbatmentEntry As ArrayList, ByRef webexeption As WebtelException.WebtelException) As Boolean
+    Public Function InsertAbatment(ByVal alist_AbatmentEntry As ArrayList, ByRef webexeption As BrasatiaException.BrasatiaException) As Boolean
         Dim con As New ConClass(mdl_dbname)
         Dim abatment_amount As Abatment_Amount
         Dim returnvalue As Boolean
@@ -343,7 +343,7 @@ Public Class DetailEntry_DALC : Implements IDisposable
     ''' Message is set to "Success" only when all three deletes each remove a row. Otherwise it is
     ''' left as it was, so the caller's object must not already hold "Success".
     ''' </summary>
-    Public Function DeleteDataAbatment(ByVal headid As Integer, ByVal serviceID As Integer, ByVal AbtId As Integer, ByRef webexeption As WebtelException.WebtelException) As Boolean
+    Public Function DeleteDataAbatment(ByVal headid As Integer, ByVal serviceID As Integer, ByVal AbtId As Integer, ByRef webexeption As BrasatiaException.BrasatiaException) As Boolean
         Dim returnvalue As Boolean
         Dim comm As OleDb.OleDbCommand
         Dim con As New ConClass(mdl_dbname)
@@ -403,7 +403,7 @@ Public Class DetailEntry_DALC : Implements IDisposable
                 If con.BeginTransaction = True Then
                     ' Finally reads Message from this object. On an empty list its existing value
                     ' decides the outcome.
-                    webex = WebtelException.WebtelException.getObject
+                    webex = BrasatiaException.BrasatiaException.getObject
                     For Each objgrosamt_serviceprovided In alist_DetailBillEntry
 
                         mdl_PartyMasterid = InsertTable(objgrosamt_serviceprovided.PartyMaster.Id, objgrosamt_serviceprovided.PartyMaster, con, "PartyMaster")
@@ -459,7 +459,7 @@ Public Class DetailEntry_DALC : Implements IDisposable
         Dim con As New ConClass(mdl_dbname)
         returnvalue = True
         Try
-            webex = WebtelException.WebtelException.getObject
+            webex = BrasatiaException.BrasatiaException.getObject
             If con.Open Then
                 If con.BeginTransaction Then
                     comm = New OleDb.OleDbCommand

@@ -1,0 +1,22 @@
+Public Class DatabaseSetupTests
+
+    ' The stand-in OleDbCommand of DBService, which the test project sees beside System.Data's.
+    Private Shared Function NewCommand() As Object
+        Return GetType(DatabaseSetup).Assembly.CreateInstance("System.Data.OleDb.OleDbCommand")
+    End Function
+
+    <Fact>
+    Public Sub InsertLeavesIdOutAndUpdateBindsItLast()
+        Dim bank As New Entity.BankMaster With {.Id = 7, .BsrCode = "0510032"}
+        Dim cmd As Object = NewCommand()
+        Assert.True(DatabaseSetup.GetInsertQuery(bank, cmd, "BankMaster"))
+        Assert.Equal("INSERT INTO BankMaster ( BsrCode   , delflag )  Values ( @BsrCode   , @delflag ) ", cmd.CommandText)
+        Assert.Equal({"@BsrCode", "@delflag"}, CType(cmd.Parameters, IEnumerable).Cast(Of Object).Select(Function(p) p.ParameterName))
+
+        cmd = NewCommand()
+        Assert.True(DatabaseSetup.GetUpdateQuery(bank, cmd, "BankMaster"))
+        Assert.Equal("UPDATE BankMaster Set BsrCode = @BsrCode , delflag = @delflag WHERE Id = @Id", cmd.CommandText)
+        Assert.Equal(New Object() {"0510032", 0, 7}, CType(cmd.Parameters, IEnumerable).Cast(Of Object).Select(Function(p) p.Value))
+    End Sub
+
+End Class
