@@ -44,14 +44,11 @@ Namespace Global.System.Data.OleDb
         End Function
     End Class
 
+    ''' <summary>Binds by position: the name and type are not used.</summary>
     Public Class OleDbParameter
-        Public ParameterName As String
-        Public OleDbType As OleDbType
         Public Value As Object
 
         Public Sub New(ByVal name As String, ByVal dataType As OleDbType)
-            ParameterName = name
-            OleDbType = dataType
         End Sub
     End Class
 

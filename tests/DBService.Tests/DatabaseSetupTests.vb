@@ -5,18 +5,22 @@ Public Class DatabaseSetupTests
         Return GetType(DatabaseSetup).Assembly.CreateInstance("System.Data.OleDb.OleDbCommand")
     End Function
 
+    Private Shared Function Values(ByVal cmd As Object) As Object()
+        Return CType(cmd.Parameters, IEnumerable).Cast(Of Object).Select(Function(p) p.Value).ToArray
+    End Function
+
     <Fact>
     Public Sub InsertLeavesIdOutAndUpdateBindsItLast()
         Dim bank As New Entity.BankMaster With {.Id = 7, .BsrCode = "0510032"}
         Dim cmd As Object = NewCommand()
         Assert.True(DatabaseSetup.GetInsertQuery(bank, cmd, "BankMaster"))
         Assert.Equal("INSERT INTO BankMaster ( BsrCode   , delflag )  Values ( @BsrCode   , @delflag ) ", cmd.CommandText)
-        Assert.Equal({"@BsrCode", "@delflag"}, CType(cmd.Parameters, IEnumerable).Cast(Of Object).Select(Function(p) p.ParameterName))
+        Assert.Equal(New Object() {"0510032", 0}, Values(cmd))
 
         cmd = NewCommand()
         Assert.True(DatabaseSetup.GetUpdateQuery(bank, cmd, "BankMaster"))
         Assert.Equal("UPDATE BankMaster Set BsrCode = @BsrCode , delflag = @delflag WHERE Id = @Id", cmd.CommandText)
-        Assert.Equal(New Object() {"0510032", 0, 7}, CType(cmd.Parameters, IEnumerable).Cast(Of Object).Select(Function(p) p.Value))
+        Assert.Equal(New Object() {"0510032", 0, 7}, Values(cmd))
     End Sub
 
 End Class
