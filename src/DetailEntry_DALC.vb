@@ -459,7 +459,7 @@ Public Class DetailEntry_DALC : Implements IDisposable
         Dim con As New ConClass(mdl_dbname)
         returnvalue = True
         Try
-            webex = BrasatiaException.BrasatiaException.getObject
+            webex = New BrasatiaException.BrasatiaException
             If con.Open Then
                 If con.BeginTransaction Then
                     comm = New OleDb.OleDbCommand
