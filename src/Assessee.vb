@@ -370,6 +370,9 @@ Imports Entity
                         End If
                     Else
                         If DatabaseSetup.GetUpdateQuery(objAcct, cmd, "AccountingCode") Then
+                            If cnclass_obj.ExecuteNonQuery(cmd) > 0 Then
+                                webex.Message = "Success"
+                            End If
                         End If
                     End If
                 End If
