@@ -269,8 +269,8 @@ last:
     End Function
 
     ''' <summary>
-    ''' Same premise table as GetPremises, plus the SettingMaster row for Fyear. SettingMaster is
-    ''' filtered by year only, with no delflag test.
+    ''' Same premise table as GetPremises, plus the SettingMaster row for Fyear and the AllHeads tree
+    ''' of GetAllHeads. SettingMaster is filtered by year only, with no delflag test.
     ''' </summary>
     Public Function GetGlobalInitData(ByVal Fyear As Integer) As DataSet
         Dim con As New ConClass(mdl_dbname), cmd As OleDbCommand
@@ -287,6 +287,7 @@ last:
                 tableList.Add("SettingMaster")
                 cmd.CommandType = CommandType.Text
                 ds_export = con.GetDataSet(cmd, select_query, tableList)
+                ds_export.Merge(GetAllHeads)
 
 
             End If
