@@ -982,9 +982,8 @@ Public Class St3Returns_Dalc
     End Function
 
     ''' <summary>
-    ''' Removes a document row for good, not by setting DelFlag. Nothing here sets Message to
-    ''' "Success", so the delete commits only if the Message passed in already reads "Success". Zero
-    ''' rows deleted sets Failed and rolls back.
+    ''' Removes a document row for good, not by setting DelFlag. A deleted row sets Message to
+    ''' "Success" and commits; zero rows deleted sets Failed and rolls back.
     ''' </summary>
     Public Function DeleteDoc(ByVal id As Integer, ByRef Webexeption As BrasatiaException.BrasatiaException) As Boolean
 
@@ -1006,7 +1005,8 @@ Public Class St3Returns_Dalc
                     cmd.CommandText = "Delete From Document_Details Where id =" & id
                     If con.ExecuteNonQuery(cmd) = 0 Then
                         webex.Message = "Failed"
-
+                    Else
+                        webex.Message = "Success"
                     End If
 
                 End If
