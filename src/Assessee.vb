@@ -20,11 +20,12 @@ Imports Entity
         Dim RetVal As Boolean = True
 
         Try
+            Me.webex = webexception
+            webex.Message = "Failed"
             If cnclass_obj.Open Then
                 If cnclass_obj.BeginTransaction Then
 
                     objAssessee = alist_Assessee(0)
-                    Me.webex = webexception
                     cmd = New OleDbCommand
 
                     If DatabaseSetup.GetInsertQuery(objAssessee, cmd, "Assessee") Then
@@ -70,6 +71,8 @@ Imports Entity
                 webex.Message = "Failed"
             End If
         Catch ex As Exception
+            webex.Message = "Failed"
+            webex.DatabaseError = ex.Message
         Finally
             If Me.webex.Message = "Success" Then
                 cnclass_obj.Commit()
@@ -217,10 +220,11 @@ Imports Entity
 
         Dim RetVal As Boolean = True
         Try
+            Me.webex = webexception
+            webex.Message = "Failed"
             If cnclass_obj.Open Then
                 If cnclass_obj.BeginTransaction Then
                     objAssessee = alist_Assessee(0)
-                    Me.webex = webexception
                     cmd = New OleDbCommand
                     If DatabaseSetup.GetUpdateQuery(objAssessee, cmd, "Assessee") Then
                         If cnclass_obj.ExecuteNonQuery(cmd) > 0 Then
@@ -246,6 +250,8 @@ Imports Entity
                 webex.Message = "Failed"
             End If
         Catch ex As Exception
+            webex.Message = "Failed"
+            webex.DatabaseError = ex.Message
         Finally
             If Me.webex.Message = "Success" Then
                 cnclass_obj.Commit()
@@ -274,13 +280,18 @@ Imports Entity
                 cmd = New OleDbCommand
                 cmd.CommandType = CommandType.Text
                 cmd.CommandText = "Update Assessee Set DelFlag = 1 Where Id = " & Id
-                cn.ExecuteNonQuery(cmd)
-                webex.Message = "Success"
+                If cn.ExecuteNonQuery(cmd) > 0 Then
+                    webex.Message = "Success"
+                Else
+                    webex.Message = "Failed"
+                End If
             Else
                 webex.Message = "Failed"
             End If
 
         Catch ex As Exception
+            webex.Message = "Failed"
+            webex.DatabaseError = ex.Message
         Finally
             If Me.webex.Message = "Failed" Then
                 RetVal = False
@@ -355,10 +366,11 @@ Imports Entity
 
         Dim RetVal As Boolean = True
         Try
+            Me.webex = webexception
+            webex.Message = "Failed"
             If cnclass_obj.Open Then
                 If cnclass_obj.BeginTransaction Then
                     objAcct = alist_Acct(0)
-                    Me.webex = webexception
                     cmd = New OleDbCommand
                     If objAcct.ID = 0 Then
                         If DatabaseSetup.GetInsertQuery(objAcct, cmd, "AccountingCode") Then
@@ -378,6 +390,8 @@ Imports Entity
                 End If
             End If
         Catch ex As Exception
+            webex.Message = "Failed"
+            webex.DatabaseError = ex.Message
         Finally
             If Me.webex.Message = "Success" Then
                 cnclass_obj.Commit()

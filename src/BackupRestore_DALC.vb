@@ -68,10 +68,11 @@ Public Class BackupRestore_DALC
 
         Dim mdl_Cmd As OleDb.OleDbCommand
         Try
+            webex = webexeption
+            webex.Message = "Failed"
             If mdl_con.Open() Then
                 If mdl_con.BeginTransaction Then
                     AssesseeID = alist_Assessee(0)
-                    webex = webexeption
                     mdl_Cmd = New OleDb.OleDbCommand
                     If GetInsertQuery(AssesseeID, mdl_Cmd, TableName:="Assessee") Then
 
@@ -126,9 +127,8 @@ Public Class BackupRestore_DALC
             End If
         Catch ex As Exception
         Finally
-            ' Commit depends only on Message, which reads "Success" only after the link row is
-            ' inserted. Several inner failures leave Message as it came in, so it should not
-            ' already read "Success" on entry.
+            ' Commit depends only on Message, which starts at "Failed" and reads "Success" only
+            ' after the link row is inserted.
             If webex.Message = "Success" Then
                 mdl_con.Commit()
             Else

@@ -23,13 +23,14 @@ Public Class BankMaster_DALC
         Dim mdl_BankMaster As Entity.BankMaster
         Dim status As Boolean = True
         Try
+            webex = Webexeption
+            webex.Message = "Failed"
 
             If mdl_Con.Open() Then
 
                 If mdl_Con.BeginTransaction Then
                     mdl_BankMaster = alist_BankMaster(0)
 
-                    webex = Webexeption
                     status = InsertTable(objEntity:=mdl_BankMaster, Con:=mdl_Con, TableName:="BankMaster")
 
                 End If
@@ -39,7 +40,7 @@ Public Class BankMaster_DALC
         Catch ex As Exception
         Finally
             ' The outcome is decided here from Message alone. An insert that adds no row leaves
-            ' Message unchanged, so it should not already read "Success" on entry.
+            ' it at "Failed".
             If webex.Message = "Success" Then
                 mdl_Con.Commit()
             Else
@@ -117,10 +118,11 @@ Public Class BankMaster_DALC
         Dim status As Boolean = True
 
         Try
+            webex = Webexeption
+            webex.Message = "Failed"
             If mdl_con.Open() Then
                 If mdl_con.BeginTransaction Then
 
-                    webex = Webexeption
                     mdl_Cmd = New OleDb.OleDbCommand
                     mdl_Cmd.CommandText = "Update BankMaster set delflag=1 where id=" & id & ""
                     mdl_Cmd.CommandType = CommandType.Text
@@ -154,10 +156,11 @@ Public Class BankMaster_DALC
         Dim mdl_BankMaster As Entity.BankMaster
         Dim Status As Boolean = True
         Try
+            webex = Webexeption
+            webex.Message = "Failed"
             If mdl_con.Open() Then
                 If mdl_con.BeginTransaction Then
                     mdl_BankMaster = alist_BankMaster(0)
-                    webex = Webexeption
                     mdl_Cmd = New OleDb.OleDbCommand
                     ' When the update changes no row, Message becomes "Failed", the transaction is
                     ' rolled back and False is returned.

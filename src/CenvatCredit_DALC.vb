@@ -14,8 +14,8 @@ Public Class CenvatCredit_DALC
     End Sub
     ''' <summary>
     ''' All entries in the list go through one transaction, so a failure in any entry also undoes
-    ''' the entries before it. An empty list runs no insert and leaves Message as it came in, which
-    ''' then decides commit or rollback.
+    ''' the entries before it. Message starts at "Failed", so an empty list runs no insert and rolls
+    ''' back.
     ''' </summary>
     Public Function Insert(ByVal alist_CenvatCredit As ArrayList, ByRef _
                       Webexeption As BrasatiaException.BrasatiaException) As Boolean
@@ -28,16 +28,18 @@ Public Class CenvatCredit_DALC
         Dim PEducessID As Integer
         Dim HSEducessID As Integer
         Try
+            webex = Webexeption
+            webex.Message = "Failed"
 
             If mdl_Con.Open() Then
                 If mdl_Con.BeginTransaction Then
-                    webex = Webexeption
 
                     For Each asd As Entity.CenvatCredit_BillDetailS In alist_CenvatCredit
-
+                        ' An entry counts as failed until its detail row is saved.
+                        webex.Message = "Failed"
 
                         ' Child rows go first so their ids exist before the detail row that points
-                        ' at them. A zero id stops this entry at that step.
+                        ' at them. A zero id stops this entry at that step, and the batch with it.
                         Partyid = InsertTable(asd.PartyMaster.Id, asd.PartyMaster, mdl_Con, "PartyMaster")
                         If Partyid > 0 Then
                             InvoiceId = InsertTable(asd.InvoiceBillId.Id, asd.InvoiceBillId, mdl_Con, "BillMaster")
@@ -67,15 +69,14 @@ Public Class CenvatCredit_DALC
                                             Else
                                                 webex.Message = "Success"
                                             End If
-                                            ' Stops at the first failed entry, and the rollback
-                                            ' below then discards every earlier entry.
-                                            If webex.Message = "Failed" Then Exit For
                                         End If
                                     End If
                                 End If
                             End If
                         End If
-
+                        ' Stops at the first failed entry, and the rollback below then discards
+                        ' every earlier entry.
+                        If webex.Message = "Failed" Then Exit For
                     Next
 
                 End If
@@ -99,8 +100,8 @@ Public Class CenvatCredit_DALC
     End Function
     ''' <summary>
     ''' Id 0 inserts and returns the new key; any other id updates that row and returns the same id.
-    ''' For example, Id 12 returns 12 even when no row matched. Message is then set to "Failed", so
-    ''' callers' &gt;0 checks still pass and only Message records the miss.
+    ''' When no row matched, for example Id 12 with no such row, it returns 0 and sets Message to
+    ''' "Failed", so callers' &gt;0 checks stop there; it also returns 0 when no query is built.
     ''' </summary>
     Private Function InsertTable(ByVal mdl_ID As Integer, ByVal objEntity As Entity.Entity_BaseClass, _
                                ByRef con As ConClass, ByVal TableName As String) As Integer
@@ -124,8 +125,13 @@ Public Class CenvatCredit_DALC
                 If GetUpdateQuery(objEntity, cmd, TableName) Then
 
 
-                    If con.ExecuteNonQuery(cmd) = 0 Then webex.Message = "Failed"
+                    If con.ExecuteNonQuery(cmd) = 0 Then
+                        webex.Message = "Failed"
+                        mdl_ID = 0
+                    End If
 
+                Else
+                    mdl_ID = 0
                 End If
         End Select
         cmd = Nothing
@@ -184,7 +190,7 @@ Public Class CenvatCredit_DALC
     ''' <summary>
     ''' Hard delete of one entry and its linked rows. Success is set only when all six deletes each
     ''' remove at least one row. A delete that removes nothing ends the chain before that, and the
-    ''' Finally rolls everything back unless Message already read "Success".
+    ''' Finally rolls everything back.
     ''' </summary>
     Public Function deleteCenvat(ByVal Cenvate_ID As Integer, ByRef Webexeption As BrasatiaException.BrasatiaException) As Double
         Dim cmd As OleDb.OleDbCommand
@@ -194,6 +200,7 @@ Public Class CenvatCredit_DALC
 
         Try
             webex = Webexeption
+            webex.Message = "Failed"
             If con.Open() Then
                 If con.BeginTransaction Then
                     '' Instead of updating delete the entries from the tables

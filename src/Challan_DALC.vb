@@ -51,9 +51,10 @@ Public Class Challan_DALC
         Dim con As New ConClass(mdl_dbname)
         Dim blnsuccess As Boolean = True
         Try
+            webex = Webexeption
+            webex.Message = "Failed"
             If con.Open Then
                 If con.BeginTransaction = True Then
-                    webex = Webexeption
                     For Each ChallanDetail As ChallanDetail In alist_Challan
 
                         Dim cmdChallan As New OleDb.OleDbCommand
@@ -85,6 +86,8 @@ Public Class Challan_DALC
                                                             If con.ExecuteNonQuery(cmdChallan) = Nothing Then
                                                                 webex.Message = "Failed"
                                                             End If
+                                                        Else
+                                                            webex.Message = "Failed"
                                                         End If
                                                     End If
                                                     If webex.Message = "Failed" Then
@@ -108,12 +111,18 @@ Public Class Challan_DALC
                                         Exit For
                                     End If
 
+                                Else
+                                    webex.Message = "Failed"
+                                    Exit For
                                 End If
                             Else
                                 webex.Message = "Failed"
                                 Exit For
                             End If
 
+                        Else
+                            webex.Message = "Failed"
+                            Exit For
                         End If
 
 
@@ -126,8 +135,7 @@ Public Class Challan_DALC
             webex.Message = "Failed"
             webex.DatabaseError = ex.ToString
         Finally
-            ' Commit depends only on Message. With an empty list it keeps whatever value it had on
-            ' entry.
+            ' Commit depends only on Message, which an empty list leaves at "Failed".
             If webex.Message = "Success" Then
                 con.Commit()
             Else
@@ -144,9 +152,10 @@ Public Class Challan_DALC
         Dim blnsuccess As Boolean = True
         Dim lngChallanId As Integer
         Try
+            webex = Webexeption
+            webex.Message = "Failed"
             If con.Open Then
                 If con.BeginTransaction = True Then
-                    webex = Webexeption
                     For Each ChallanDetail As ChallanDetail In alist_Challan
                         ' The parent row goes first because its new ID becomes ChallanId on the
                         ' payment, tax and other-expense rows.
@@ -196,8 +205,7 @@ Public Class Challan_DALC
             webex.Message = "Failed"
             webex.DatabaseError = ex.ToString
         Finally
-            ' Commit depends only on Message. With an empty list it keeps whatever value it had on
-            ' entry.
+            ' Commit depends only on Message, which an empty list leaves at "Failed".
             If webex.Message = "Success" Then
                 con.Commit()
             Else
@@ -256,13 +264,14 @@ Public Class Challan_DALC
         Dim con As New ConClass(mdl_dbname)
         Try
             webex = Webexeption
+            webex.Message = "Failed"
             If con.Open Then
                 If con.BeginTransaction Then
                     Dim Command As New OleDb.OleDbCommand
                     Command.CommandType = CommandType.Text
                     Command.CommandText = "delete From Challan Where id =" & ChallanId
-                    ' If no Challan row has this ID, Message keeps the value passed in, and that
-                    ' value decides commit or rollback.
+                    ' If no Challan row has this ID, Message stays "Failed" and the delete rolls
+                    ' back.
                     If con.ExecuteNonQuery(Command) > 0 Then
                         webex.Message = "Success"
                         Command = New OleDb.OleDbCommand
@@ -454,9 +463,10 @@ Public Class Challan_DALC
         Dim LatestChallanID As String = ""
         Dim lngChallanId As Integer
         Try
+            webex = Webexeption
+            webex.Message = "Failed"
             If con.Open Then
                 If con.BeginTransaction = True Then
-                    webex = Webexeption
                     For Each ChallanDetail As ChallanDetail In alist_Challan
                         lngChallanId = InsertTable(ChallanDetail.Challan, con, "Challan")
                         If lngChallanId > 0 Then
@@ -550,8 +560,8 @@ Public Class Challan_DALC
             webex.Message = "Failed"
             webex.DatabaseError = ex.ToString
         Finally
-            ' Commit depends only on Message. It is "Success" only if every challan passed; with
-            ' an empty list it keeps whatever value it had on entry.
+            ' Commit depends only on Message. It is "Success" only if every challan passed; an
+            ' empty list leaves it at "Failed".
             If webex.Message = "Success" Then
                 con.Commit()
             Else

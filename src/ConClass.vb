@@ -82,7 +82,8 @@ Public Class ConClass
 	Public Function Open() As Boolean
 		Dim Result As Boolean = False
 		' With no registered string nothing is opened and False is returned. Each successful
-		' call puts a new connection object in CurrentCon.
+		' call puts a new connection object in CurrentCon, after closing one still open.
+		If ConOpened Then Close()
 		If localcon.Length > 0 Then
 			Try
 				CurrentCon = New OleDbConnection(localcon)
@@ -171,13 +172,14 @@ Public Class ConClass
 	Public Function Close() As Boolean
 		Dim Result As Boolean = False
 
-		' Returns False if Open never succeeded. The transaction flag is left as it is.
+		' Returns False if Open never succeeded. Closing ends any transaction on the connection.
 		If ConOpened Then
 			Try
 				CurrentCon.Close()
 				CurrentCon.Dispose()
 				Result = True
 				IsOpen = False
+				Transaction = False
 			Catch ex As Exception
                    setDataBaseErrorMessage(ex.Message)
 			End Try
@@ -190,7 +192,7 @@ Public Class ConClass
 	Public Shared Function CreateSQLConnection(ByVal DataSource As String, ByVal UserName As String, ByVal Password As String, ByVal ServerName As String) As Boolean
 		Dim LOCON As String = ""
 		' Registered under DataSource. The result is whatever SetGlobalConnection returns.
-		LOCON = "Server=" + ServerName & ";Database=" & DataSource & ";User ID=" & UserName & ";Password=" & Password & "; Max Pool Size = 20 "
+		LOCON = "Provider=SQLOLEDB;Server=" + ServerName & ";Database=" & DataSource & ";User ID=" & UserName & ";Password=" & Password & "; Max Pool Size = 20 "
 		Return SetGlobalConnection(LOCON, DataSource)
 
 	End Function

@@ -53,12 +53,11 @@ Public Class DatabaseSetup
         Cnt = 0
         Try
             Do
-                ' The last field is always written with a leading comma, so a non-Id field must
-                ' come before it. This check runs before the Id check, so an Id in last place is
-                ' inserted.
+                ' The last field closes both lists, after a comma unless it is the only column.
+                ' This check runs before the Id check, so an Id in last place is inserted.
                 If objEntity.IsLastItem() Then
-                    ChrQuery.Append(" , " & objEntity.GetObjName & " ) ")
-                    ChrValue.Append(" , @" & objEntity.GetObjName & " ) ")
+                    ChrQuery.Append(If(Cnt = 0, "", " , ") & objEntity.GetObjName & " ) ")
+                    ChrValue.Append(If(Cnt = 0, "", " , ") & "@" & objEntity.GetObjName & " ) ")
                 ElseIf objEntity.GetObjName = "Id" Then
                     'Skipping Inserting the Id Column
                     Continue Do

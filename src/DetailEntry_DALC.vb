@@ -14,8 +14,8 @@ Public Class DetailEntry_DALC : Implements IDisposable
     End Sub
     ''' <summary>
     ''' For each entry, rows are saved in this order: PartyMaster, BillMaster, ServiceDetail,
-    ''' AllHeadsData, ReceiptMaster, and then GrossAmt_BillDetail. Only the last Message value
-    ''' decides commit or rollback.
+    ''' AllHeadsData, ReceiptMaster, and then GrossAmt_BillDetail. The first entry that fails ends
+    ''' the loop, and anything but a last Message of "Success" rolls back.
     ''' </summary>
     Public Function Insert(ByVal alist_DetailBillEntry As ArrayList, ByRef webexeption As BrasatiaException.BrasatiaException) As Boolean
         Dim con As New ConClass(mdl_dbname)
@@ -24,16 +24,17 @@ Public Class DetailEntry_DALC : Implements IDisposable
         Dim mdl_PartyMasterid, mdl_BillMasterID, mdl_servicedetailID, mdl_allheadID, mdl_RecID As Integer
         returnvalue = True
         Try
+            ' InsertTable writes its results into this same object, and the Finally block reads
+            ' it. It starts at "Failed", so an empty list rolls back.
+            webex = webexeption
+            webex.Message = "Failed"
             If con.Open = True Then
                 If con.BeginTransaction = True Then
-                    ' InsertTable writes its results into this same object, and the Finally block
-                    ' reads it. On an empty list no Message is written, so the value the caller
-                    ' passed in decides the outcome.
-                    webex = webexeption
                     For Each objgrosamt_serviceprovided In alist_DetailBillEntry
+                        webex.Message = "Failed"
 
-                        ' A parent step that returns 0 skips the rest of that entry and the loop
-                        ' moves on. Message is not changed at that point.
+                        ' A parent step that returns 0 skips the rest of that entry, which then
+                        ' stays "Failed".
                         mdl_PartyMasterid = InsertTable(objgrosamt_serviceprovided.PartyMaster.Id, objgrosamt_serviceprovided.PartyMaster, con, "PartyMaster")
                         If mdl_PartyMasterid > 0 Then
                             mdl_BillMasterID = InsertTable(objgrosamt_serviceprovided.BillMaster.Id, objgrosamt_serviceprovided.BillMaster, con, "BillMaster")
@@ -58,9 +59,6 @@ Public Class DetailEntry_DALC : Implements IDisposable
                                             Else
                                                 webex.Message = "Success"
                                             End If
-                                            ' Stopping at the first failure leaves Message as
-                                            ' "Failed", so Finally rolls back the whole batch.
-                                            If webex.Message = "Failed" Then Exit For
                                         End If
 
 
@@ -69,6 +67,9 @@ Public Class DetailEntry_DALC : Implements IDisposable
 
                             End If
                         End If
+                        ' Stopping at the first failure leaves Message as "Failed", so Finally
+                        ' rolls back the whole batch.
+                        If webex.Message = "Failed" Then Exit For
                     Next
                 End If
             End If
@@ -92,9 +93,9 @@ Public Class DetailEntry_DALC : Implements IDisposable
     End Function
     ''' <summary>
     ''' An Id of 0 means a new row: it is inserted and the new id is returned, for example 0 in and
-    ''' 57 out. A non-zero Id is updated and returned unchanged, for example 12 in and 12 out, even
-    ''' when no row was updated. Only Message marks that case. The method returns 0 when the insert
-    ''' query cannot be built or no row is inserted.
+    ''' 57 out. A non-zero Id is updated and returned unchanged, for example 12 in and 12 out. The
+    ''' method returns 0 when a query cannot be built, no row is inserted, or no row was updated;
+    ''' the last also sets Message to "Failed".
     ''' </summary>
     Private Function InsertTable(ByVal mdl_ID As Integer, ByVal objEntity As Entity.Entity_BaseClass, ByRef con As ConClass, ByVal TableName As String) As Integer
         Dim comm As New OleDb.OleDbCommand
@@ -116,7 +117,10 @@ Public Class DetailEntry_DALC : Implements IDisposable
             If DatabaseSetup.GetUpdateQuery(objEntity, comm, TableName) = True Then
                 If con.ExecuteNonQuery(comm) = 0 Then
                     webex.Message = "Failed"
+                    mdl_id_table = 0
                 End If
+            Else
+                mdl_id_table = 0
             End If
         End If
         comm = Nothing
@@ -163,7 +167,7 @@ Public Class DetailEntry_DALC : Implements IDisposable
     End Function
     ''' <summary>
     ''' Deletes each entry's rows in the same order as Insert. An entry whose parent row deletes
-    ''' nothing is skipped without setting Message.
+    ''' nothing fails, and with it the whole batch.
     ''' </summary>
     Public Function DeleteRec(ByVal alist_Delete As ArrayList, ByRef webexeption As BrasatiaException.BrasatiaException) As Boolean
         Dim con As New ConClass(mdl_dbname)
@@ -176,14 +180,16 @@ Public Class DetailEntry_DALC : Implements IDisposable
 
 
         Try
+            ' This is the caller's object, read by Finally. It starts at "Failed", so an empty
+            ' list rolls back.
+            webex = webexeption
+            webex.Message = "Failed"
 
             If con.Open = True Then
                 If con.BeginTransaction = True Then
 
-                    ' This is the caller's object, read by Finally. On an empty list its existing
-                    ' Message decides commit or rollback.
-                    webex = webexeption
                     For Each objgrosamt_serviceprovided In alist_Delete
+                        webex.Message = "Failed"
 
 
                         mdl_PartyMasterid = deletetable(objgrosamt_serviceprovided.PartyMaster.Id, con, "PartyMaster")
@@ -202,9 +208,6 @@ Public Class DetailEntry_DALC : Implements IDisposable
                                             Else
                                                 webex.Message = "Failed"
                                             End If
-                                            ' The first failed GrossAmt_BillDetail delete ends the
-                                            ' loop and rolls back everything.
-                                            If webex.Message = "Failed" Then Exit For
                                         End If
 
 
@@ -213,6 +216,9 @@ Public Class DetailEntry_DALC : Implements IDisposable
 
                             End If
                         End If
+                        ' The first entry that is not wholly deleted ends the loop and rolls back
+                        ' everything.
+                        If webex.Message = "Failed" Then Exit For
                     Next
                 End If
             End If
@@ -251,7 +257,7 @@ Public Class DetailEntry_DALC : Implements IDisposable
     End Function
     ''' <summary>
     ''' Saves ServiceDetail and AllHeadsData first, then AbatmentClaim with both of their new ids.
-    ''' Commit follows the same last-Message rule as Insert.
+    ''' Commit follows the same rule as Insert.
     ''' </summary>
     Public Function InsertAbatment(ByVal alist_AbatmentEntry As ArrayList, ByRef webexeption As BrasatiaException.BrasatiaException) As Boolean
         Dim con As New ConClass(mdl_dbname)
@@ -260,10 +266,12 @@ Public Class DetailEntry_DALC : Implements IDisposable
         Dim mdl_servicedetailID, mdl_allheadID As Integer
         returnvalue = True
         Try
+            webex = webexeption
+            webex.Message = "Failed"
             If con.Open = True Then
                 If con.BeginTransaction = True Then
-                    webex = webexeption
                     For Each abatment_amount In alist_AbatmentEntry
+                        webex.Message = "Failed"
 
                         mdl_servicedetailID = InsertTable(abatment_amount.ServiceDetail.Id, abatment_amount.ServiceDetail, con, "ServiceDetail")
                         If mdl_servicedetailID > 0 Then
@@ -276,12 +284,11 @@ Public Class DetailEntry_DALC : Implements IDisposable
                                 Else
                                     webex.Message = "Success"
                                 End If
-                                ' The first failed AbatmentClaim save ends the loop and rolls back
-                                ' the whole batch.
-                                If webex.Message = "Failed" Then Exit For
                             End If
 
                         End If
+                        ' The first failed claim ends the loop and rolls back the whole batch.
+                        If webex.Message = "Failed" Then Exit For
                     Next
 
                 End If
@@ -340,8 +347,8 @@ Public Class DetailEntry_DALC : Implements IDisposable
 
     End Function
     ''' <summary>
-    ''' Message is set to "Success" only when all three deletes each remove a row. Otherwise it is
-    ''' left as it was, so the caller's object must not already hold "Success".
+    ''' Message is set to "Success" only when all three deletes each remove a row. Otherwise it
+    ''' stays "Failed".
     ''' </summary>
     Public Function DeleteDataAbatment(ByVal headid As Integer, ByVal serviceID As Integer, ByVal AbtId As Integer, ByRef webexeption As BrasatiaException.BrasatiaException) As Boolean
         Dim returnvalue As Boolean
@@ -352,6 +359,7 @@ Public Class DetailEntry_DALC : Implements IDisposable
             ' This is assigned before Open, so Finally reads the caller's object even when the
             ' connection fails to open.
             webex = webexeption
+            webex.Message = "Failed"
             If con.Open Then
                 If con.BeginTransaction Then
                     comm = New OleDb.OleDbCommand
@@ -390,7 +398,7 @@ Public Class DetailEntry_DALC : Implements IDisposable
     End Function
     ''' <summary>
     ''' Same flow as Insert, but with no BillMaster row, so BillMasterId is never assigned here.
-    ''' Results go only to the object returned by getObject, not to a caller's object.
+    ''' Results go only to an object of its own, not to a caller's object.
     ''' </summary>
     Public Function InsertDocEntry1(ByVal alist_DetailBillEntry As ArrayList) As Boolean
         Dim con As New ConClass(mdl_dbname)
@@ -399,12 +407,13 @@ Public Class DetailEntry_DALC : Implements IDisposable
         Dim mdl_PartyMasterid, mdl_servicedetailID, mdl_allheadID, mdl_RecID As Integer
         returnvalue = True
         Try
+            ' Finally reads Message from this object. On an empty list it is still empty, which
+            ' rolls back.
+            webex = New BrasatiaException.BrasatiaException
             If con.Open = True Then
                 If con.BeginTransaction = True Then
-                    ' Finally reads Message from this object. On an empty list its existing value
-                    ' decides the outcome.
-                    webex = BrasatiaException.BrasatiaException.getObject
                     For Each objgrosamt_serviceprovided In alist_DetailBillEntry
+                        webex.Message = "Failed"
 
                         mdl_PartyMasterid = InsertTable(objgrosamt_serviceprovided.PartyMaster.Id, objgrosamt_serviceprovided.PartyMaster, con, "PartyMaster")
                         If mdl_PartyMasterid > 0 Then
@@ -424,12 +433,12 @@ Public Class DetailEntry_DALC : Implements IDisposable
                                         Else
                                             webex.Message = "Success"
                                         End If
-                                        If webex.Message = "Failed" Then Exit For
                                     End If
 
                                 End If
                             End If
                         End If
+                        If webex.Message = "Failed" Then Exit For
                     Next
                 End If
             End If

@@ -757,6 +757,7 @@ Public Class GetRemotClassObject
     Public Function DALC_InsertAccount(ByVal alist_Acct As ArrayList, ByRef webex As BrasatiaException.BrasatiaException) As Boolean
         Dim obj_DALC As New Assessee
         DALC_InsertAccount = obj_DALC.InsertAccount(alist_Acct, webex)
+        obj_DALC.Dispose()
     End Function
 
 End Class

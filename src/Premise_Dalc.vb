@@ -81,13 +81,14 @@ Public Class Premise_Dalc
 
 
         Try
+            webex = webexecption
+            webex.Message = "Failed"
 
             If con.Open Then
                 If con.BeginTransaction Then
                     ' Position 0 is the premise row. Its new ID is the key that every link row
                     ' below is tied to.
                     AssesseeSTCDetail = alist_Permisses(0)
-                    webex = webexecption
                     ' Each detail row is inserted before its link row, because the link row needs
                     ' the new ID. Swapping any pair would write a zero key.
                     AssesseeSTCDetailID = InsertTable(AssesseeSTCDetail, con, "AssesseeSTCDetail")
@@ -198,6 +199,8 @@ last:
                 End If
             End If
         Catch ex As Exception
+            webex.Message = "Failed"
+            webex.DatabaseError = ex.Message
         Finally
             ' The commit depends only on the message text. InsertTable and the loop write Failed
             ' into the same object, so their failures reach this test.
@@ -477,13 +480,14 @@ last:
         Dim EachAppliaceNotification As ExemptionNotificationNo, EachApplianceNotification As ExemptionNotificationNo
 
         Try
+            webex = webexecption
+            webex.Message = "Failed"
 
             If con.Open Then
 
                 If con.BeginTransaction Then
 
                     AssesseeSTCDetail = alist_Permisses(0)
-                    webex = webexecption
 
                     cmd = New OleDb.OleDbCommand
 
@@ -574,6 +578,9 @@ last:
                                                                                     webex.Message = "Failed"
                                                                                     GoTo last
                                                                                 End If
+                                                                            Else
+                                                                                webex.Message = "Failed"
+                                                                                GoTo last
                                                                             End If
                                                                         End If
                                                                     Next
@@ -644,7 +651,7 @@ last:
     ''' premise row and its details stay in place. They drop out of every list that tests delflag.
     ''' </summary>
     Public Function DeleteRec(ByVal id As Integer) As Boolean
-        Dim Out As Boolean = True
+        Dim Out As Boolean = False
 
         Dim cmd As System.Data.OleDb.OleDbCommand, con As New ConClass(mdl_dbname)
         Try
@@ -686,6 +693,7 @@ last:
         Dim con As New ConClass(mdl_dbname)
         Try
             webex = webexecption
+            webex.Message = "Failed"
 
             If con.Open Then
                 If con.BeginTransaction Then
@@ -762,7 +770,7 @@ last:
 
     ''' <summary>
     ''' Deletes one notification row outside any transaction. It returns False when no row matched
-    ''' the ID.
+    ''' the ID, the database does not open or the delete throws.
     ''' </summary>
     Public Function DeleteNotification(ByVal Id As Integer) As Boolean
         Dim Out As Boolean = True
@@ -777,9 +785,11 @@ last:
                     Out = False
                 End If
 
+            Else
+                Out = False
             End If
         Catch ex As Exception
-
+            Out = False
         Finally
             con.Close()
             cmd = Nothing
@@ -828,22 +838,22 @@ last:
 
         Dim items As IEnumerator = alist_rec.GetEnumerator
         Try
+            ' This uses its own error object rather than one from the caller. The caller only sees
+            ' the returned Boolean.
+            webex = New BrasatiaException.BrasatiaException
             If con.Open Then
                 If con.BeginTransaction Then
-                    ' This uses its own error object rather than one from the caller. The caller
-                    ' only sees the returned Boolean.
-                    webex = BrasatiaException.BrasatiaException.getObject
                     While items.MoveNext
 
                         cmd = New OleDb.OleDbCommand
                         cmd.CommandType = CommandType.Text
                         cmd.CommandText = "delete From ExemptionNotificationNo Where ID=?"
                         cmd.Parameters.AddWithValue("@ID", items.Current)
-                        ' The message is overwritten on each pass, so only the last ID decides the
-                        ' commit. For example, with IDs [5, 9], if 5 is not found and 9 is
-                        ' deleted, the message reads Success and both passes are committed.
+                        ' The first ID not found ends the loop and rolls back every pass. For
+                        ' example, with IDs [5, 9], if 5 is not found, 9 is not deleted either.
                         If con.ExecuteNonQuery(cmd) = 0 Then
                             webex.Message = "Failed"
+                            Exit While
                         Else
                             webex.Message = "Success"
                         End If
@@ -851,6 +861,8 @@ last:
                 End If
             End If
         Catch ex As Exception
+            webex.Message = "Failed"
+            webex.DatabaseError = ex.Message
         Finally
             If webex.Message = "Success" Then
                 con.Commit()

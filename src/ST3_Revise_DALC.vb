@@ -103,10 +103,11 @@ Public Class St3_Revise_DALC
         Dim ReturnValue As Boolean = False
         Dim lastInsertedID As Integer
         Try
+            webex = webexeption
+            webex.Message = "Failed"
             If con.Open() Then
                 If con.BeginTransaction() Then
                     objRevise = alist_revise(0)
-                    webex = webexeption
                     lastInsertedID = InsertTable(objRevise, con, "Revice_Information")
                     If lastInsertedID > 0 Then
                         webex.Message = "Success"

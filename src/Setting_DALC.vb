@@ -15,22 +15,24 @@ Public Class Setting_DALC
         mdl_dbname = DatabaseSetup.DBComp & CompID & ".mdb"
     End Sub
     ''' <summary>
-    ''' Returns False only when an exception is thrown. It still returns True when no insert query
-    ''' is built or no row is written, so callers should also check webex.Message.
+    ''' Returns True only when a row was written; False when no insert query is built, no row is
+    ''' written or an exception is thrown.
     ''' </summary>
     Private Function InsertTable(ByVal objEntity As Entity.Entity_BaseClass, ByRef con As ConClass, ByVal TableName As String) As Boolean
         Dim cmd As New OleDb.OleDbCommand
+        Dim Written As Boolean = False
         Try
             If DatabaseSetup.GetInsertQuery(objEntity, cmd, TableName) Then
                 If con.ExecuteNonQuery(cmd) > 0 Then
                     webex.Message = "Success"
+                    Written = True
                 End If
             End If
             cmd = Nothing
         Catch ex As Exception
             Return False
         End Try
-        Return True
+        Return Written
     End Function
     ''' <summary>
     ''' Only the first item of the list is used. An Id above zero updates the existing row, and zero
@@ -43,12 +45,13 @@ Public Class Setting_DALC
         Dim ReturnValue As Boolean = True
 
         Try
+            ' The caller's exception object is kept in the field so InsertTable can set its
+            ' Message inside the same transaction.
+            webex = webexeption
+            webex.Message = "Failed"
             If con.Open() Then
                 If con.BeginTransaction() Then
                     objSetting = alist_setting(0)
-                    ' The caller's exception object is kept in the field so InsertTable can set
-                    ' its Message inside the same transaction.
-                    webex = webexeption
                     If objSetting.Id > 0 Then
                         cmd = New OleDb.OleDbCommand
                         If DatabaseSetup.GetUpdateQuery(objSetting, cmd, "SettingMaster") Then
@@ -70,8 +73,8 @@ Public Class Setting_DALC
         Catch ex As Exception
 
         Finally
-            ' Message alone decides the outcome. Exactly "Success" commits; any other value,
-            ' including one left over from before the call, rolls back and returns False.
+            ' Message alone decides the outcome. Exactly "Success" commits; any other value rolls
+            ' back and returns False.
             If webex.Message = "Success" Then
                 con.Commit()
             Else

@@ -24,8 +24,8 @@ Public Class St3Returns_Dalc
     ''' Saves a new return for one period in a single transaction. Heads, attributes, challans,
     ''' documents and the memorandum are inserted, then the previous revision is flagged as not
     ''' latest. Webexeption carries the outcome. Its Message decides commit or rollback, and
-    ''' InsertTable writes DatabaseError into it. If the head list is empty, no head step writes a
-    ''' Message, so the caller's initial Message decides.
+    ''' InsertTable writes DatabaseError into it. Message starts at "Failed", so an empty head list
+    ''' saves nothing.
     ''' </summary>
     Public Function Insert(ByVal AssesseeForFyearID As Integer, ByVal Period As String, _
                            ByVal ReviseID As Integer, ByVal RevisedSr As Integer, _
@@ -53,14 +53,13 @@ Public Class St3Returns_Dalc
         Period = SafeIdList(Period)
 
         Try
-
+            ' InsertTable writes to webex, so it must point at the caller's object before the
+            ' first insert.
+            webex = Webexeption
+            webex.Message = "Failed"
 
             If con.Open Then
                 If con.BeginTransaction Then
-
-                    ' InsertTable writes to webex, so it must point at the caller's object before
-                    ' the first insert.
-                    webex = Webexeption
 
                     Dim en As IEnumerator = alist_AllheadsData.GetEnumerator
                     Dim index As Integer = 0
@@ -278,7 +277,9 @@ Public Class St3Returns_Dalc
                         cmd.CommandText = "Update AdvPayment_ChallanDetail Set IsLatest = @IsLatest Where Id in (" & ChallanID & ")"
                         cmd.Parameters.Add(AddParameter("@IsLatest", IsLatest, OleDb.OleDbType.Integer))
 
-                        If con.ExecuteNonQuery(cmd) > 0 Then
+                        ' A revision may have no advance-payment challans. With an empty ChallanID
+                        ' the challan update is skipped.
+                        If ChallanID.Length = 0 OrElse con.ExecuteNonQuery(cmd) > 0 Then
 
                             cmd = New OleDb.OleDbCommand
                             cmd.CommandType = CommandType.Text
@@ -328,6 +329,8 @@ Public Class St3Returns_Dalc
             End If
 
         Catch ex As Exception
+            webex.Message = "Failed"
+            webex.DatabaseError = ex.Message
         Finally
             ' Whether to commit depends only on the Message left by the last step. Anything other
             ' than "Success" rolls back every insert and flag change, and the method returns
@@ -456,8 +459,8 @@ Public Class St3Returns_Dalc
     End Function
     ''' <summary>
     ''' Saves edits to an existing return in one transaction. Heads with ID above 0 are updated and
-    ''' those with ID 0 are inserted. Challans, documents and the memorandum follow the same commit
-    ''' rule as Insert.
+    ''' those with ID 0 are inserted, each with the attribute row at its own index. Challans,
+    ''' documents and the memorandum follow the same commit rule as Insert.
     ''' </summary>
     Public Function Update(ByVal alist_AllheadsData As ArrayList, ByVal alist_AssessMemorandom As ArrayList, _
                             ByVal alist_HeadsAttributesData As ArrayList, ByVal alist_AdvPayment_ChallanDetail As ArrayList, _
@@ -474,11 +477,11 @@ Public Class St3Returns_Dalc
         Dim j As Short = 0
 
         Try
+            webex = Webexeption
+            webex.Message = "Failed"
 
             If con.Open Then
                 If con.BeginTransaction Then
-
-                    webex = Webexeption
 
                     Dim en As IEnumerator = alist_AllheadsData.GetEnumerator
 
@@ -489,7 +492,7 @@ Public Class St3Returns_Dalc
                         AllheadsData = en.Current
                         AllHeadsAttributeData = alist_HeadsAttributesData.Item(i)
 
-                        i = 1
+                        i = i + 1
                         cmd = New OleDb.OleDbCommand
 
                         ' Challan-bearing heads take the next challan from
@@ -539,6 +542,8 @@ Public Class St3Returns_Dalc
                                         webex.Message = "Failed"
 
                                     End If
+                                Else
+                                    webex.Message = "Failed"
                                 End If
 
                             Else
@@ -568,7 +573,8 @@ Public Class St3Returns_Dalc
                             End If
                         Else
 
-                            If Not AllheadsData.AllHeadsID = 179 Then
+                            ' Existing heads are updated here; new ones (ID 0) are inserted below.
+                            If Not AllheadsData.AllHeadsID = 179 AndAlso AllheadsData.ID > 0 Then
 
                                 If GetUpdateQuery(AllheadsData, cmd, "AllServiceData") Then
 
@@ -580,6 +586,8 @@ Public Class St3Returns_Dalc
                                         webex.Message = "Failed"
                                     End If
 
+                                Else
+                                    webex.Message = "Failed"
                                 End If
                             Else
 
@@ -656,6 +664,9 @@ Public Class St3Returns_Dalc
                                         webex.Message = "Failed"
                                         Exit While
                                     End If
+                                Else
+                                    webex.Message = "Failed"
+                                    Exit While
                                 End If
                             End If
                         End While
@@ -677,6 +688,8 @@ Public Class St3Returns_Dalc
                                 webex.Message = "Failed"
 
                             End If
+                        Else
+                            webex.Message = "Failed"
                         End If
 
                     End If
@@ -686,7 +699,8 @@ Public Class St3Returns_Dalc
             End If
 
         Catch ex As Exception
-
+            webex.Message = "Failed"
+            webex.DatabaseError = ex.Message
         Finally
 
             ' Any outcome other than a last Message of "Success" rolls back all head, challan,
@@ -993,6 +1007,7 @@ Public Class St3Returns_Dalc
 
         Try
             webex = Webexeption
+            webex.Message = "Failed"
 
             If con.Open Then
 
@@ -1148,11 +1163,11 @@ Public Class St3Returns_Dalc
         Dim Success As Boolean = True
 
         Try
+            webex = Webexeption
+            webex.Message = "Failed"
 
             If con.Open Then
                 If con.BeginTransaction Then
-
-                    webex = Webexeption
 
                     Dim en As IEnumerator = alist_AllheadsData.GetEnumerator
 
@@ -1237,11 +1252,11 @@ Public Class St3Returns_Dalc
 
 
         Catch ex As Exception
-
+            webex.Message = "Failed"
+            webex.DatabaseError = ex.Message
         Finally
 
-            ' When no row was updated at all, the caller's initial Message alone decides commit or
-            ' rollback.
+            ' When no row was updated at all, Message stays "Failed" and the call rolls back.
             If webex.Message = "Success" Then
                 con.Commit()
             Else

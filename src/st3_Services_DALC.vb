@@ -32,9 +32,10 @@ Public Class St3_Services_DALC
         Dim I As Integer = 0
         Dim NewInsertedID As Integer
         Try
+            webex = Webtexeption
+            webex.Message = "Failed"
             If con.Open() Then
                 If con.BeginTransaction() Then
-                    webex = Webtexeption
                     For Each objAllHeadsData In alist_AllheadsData
                         objAllHeadsAttributesData = alist_HeadsAttributesData.Item(I) 'aSSIGNING aLLHEADSaTTTRIBUTESdATA wITH IDEX OF aLLHeadsData
                         NewInsertedID = InsertTable(objAllHeadsData, con, "AllHeadsData")
@@ -90,7 +91,8 @@ Public Class St3_Services_DALC
             End If
 
         Catch ex As Exception
-
+            webex.Message = "Failed"
+            webex.DatabaseError = ex.Message
         Finally
             If webex.Message = "Success" Then
                 con.Commit()
@@ -132,8 +134,8 @@ Public Class St3_Services_DALC
         Return LastInsertId
     End Function
     ''' <summary>
-    ''' Every item must update at least one row or the whole batch rolls back. With an empty list,
-    ''' Message keeps the caller's value, which alone decides commit or rollback.
+    ''' Every item must update at least one row or the whole batch rolls back, as does an empty
+    ''' list.
     ''' </summary>
     Public Function Update(ByVal alist_AllheadsData As ArrayList, ByRef Webtexeption As BrasatiaException.BrasatiaException) As Boolean
         Dim con As ConClass = New ConClass(mdl_dbname)
@@ -141,9 +143,10 @@ Public Class St3_Services_DALC
         Dim objAllHeadsData As Entity.AllHeadsData
         Dim ReturnValue As Boolean = True
         Try
+            webex = Webtexeption
+            webex.Message = "Failed"
             If con.Open() Then
                 If con.BeginTransaction() Then
-                    webex = Webtexeption
                     For Each objAllHeadsData In alist_AllheadsData
                         cmd = New OleDb.OleDbCommand
                         If DatabaseSetup.GetUpdateQuery(objAllHeadsData, cmd, "AllHeadsData") = True Then
@@ -152,6 +155,8 @@ Public Class St3_Services_DALC
                             Else
                                 webex.Message = "Failed"
                             End If
+                        Else
+                            webex.Message = "Failed"
                         End If
                         If webex.Message = "Failed" Then
                             Exit For
@@ -160,7 +165,8 @@ Public Class St3_Services_DALC
                 End If
             End If
         Catch ex As Exception
-
+            webex.Message = "Failed"
+            webex.DatabaseError = ex.Message
         Finally
             If webex.Message = "Success" Then
                 con.Commit()

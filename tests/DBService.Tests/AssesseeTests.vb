@@ -11,6 +11,13 @@ Public Class AssesseeTests
         Dim login As Integer = ds.Tables("Assessee").Select("Id = " & id)(0)("LoginID")
         Assert.Equal("admin", ds.Tables("Login").Select("Id = " & login)(0)("LoginName"))
         Assert.True(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Database", "Comp" & id & ".mdb")))
+        Dim offline As New ArrayList From {New Entity.Assessee With {.DisplayName = "Offline"}, New Entity.Login, New Entity.AsseesseeLogin}
+        Assert.False(WithoutOrganisationDatabase(Function() Facade.Assessee_Insert(offline, Done())))
+        ' A login that can't be written leaves no taxpayer behind.
+        Dim name As String = Guid.NewGuid.ToString
+        Dim noLogin As New ArrayList From {New Entity.Assessee With {.DisplayName = name}, New Entity.Login With {.LoginName = Nothing}, New Entity.AsseesseeLogin}
+        Assert.False(Facade.Assessee_Insert(noLogin, Done()))
+        Assert.Empty(Facade.Assessee_GetDataAssessee().Tables("Assessee").Select("DisplayName = '" & name & "'"))
     End Sub
 
     <Fact>

@@ -36,6 +36,8 @@ Public Class ChallanTests
         Dim id As Integer = AddBank("0510002")
         Assert.True(F.BankMaster_Update(New ArrayList From {New Entity.BankMaster With {.Id = id, .BsrCode = "0510003"}}, Comp, New BrasatiaException.BrasatiaException))
         Assert.Equal({"0510001", "0510003"}, F.BankMaster_GetBankMaster(Comp).Tables("BankMaster").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("BsrCode"))))
+        Assert.False(F.BankMaster_Insert(New ArrayList From {New Entity.BankMaster With {.BsrCode = "0510004"}}, NoCompany, Done()))
+        Assert.False(F.BankMaster_Update(New ArrayList From {New Entity.BankMaster With {.Id = id, .BsrCode = "0510004"}}, NoCompany, Done()))
     End Sub
 
     <Fact>
@@ -56,6 +58,7 @@ Public Class ChallanTests
         Assert.Empty(F.Challan_GetDataChallanMas(Fy, Comp).Tables("BankMaster").Rows)
         Assert.False(F.BSRCOde_CheckExits("0510001", Comp))
         Assert.False(F.BankMaster_DeleteBankMaster(99, Comp, New BrasatiaException.BrasatiaException))
+        Assert.False(F.BankMaster_DeleteBankMaster(id, NoCompany, Done()))
     End Sub
 
     <Fact>
@@ -69,6 +72,7 @@ Public Class ChallanTests
         Assert.Equal(2, ds.Tables("Challan_OtherExpense").Rows.Count)
         Assert.Equal("102", F.Challan_GetDataChallanList(Fy, 5, Comp).Tables("Challan").Rows(0)("Challan_No"))
         Assert.Equal(5, F.Challan_GetDataChallanMas(Fy, Comp).Tables("ApplicableServices").Rows(0)("ServiceID"))
+        Assert.False(F.Challan_Insert(New ArrayList From {Chal("103", 6)}, NoCompany, Done()))
     End Sub
 
     <Fact>
@@ -79,6 +83,7 @@ Public Class ChallanTests
         Assert.True(F.Challan_Insert(Fy, 0, 0, "4,5,6", New ArrayList From {Chal("201", 4, 1)}, Comp, New BrasatiaException.BrasatiaException))
         Assert.Equal(1, F.Challan_CheckRecordExist(Fy, 0, 1, "4,5,6", Comp))
         Assert.Equal(1, F.Challan_GetMaxRevised_SR(Fy, "4,5,6", Comp))
+        Assert.False(F.Challan_Insert(Fy, 0, 1, "4,5,6", New ArrayList From {Chal("202", 4, 2)}, NoCompany, Done()))
     End Sub
 
     <Fact>
@@ -104,6 +109,7 @@ Public Class ChallanTests
         Assert.Equal("101A", ds.Tables("Challan").Rows(0)("Challan_No"))
         Assert.Equal(250.0, ds.Tables("Challan").Rows(0)("ServiceTax"))
         Assert.Equal(2, ds.Tables("Challan_OtherExpense").Rows.Count)
+        Assert.False(F.Challan_Update(New ArrayList From {c}, NoCompany, Done()))
     End Sub
 
     <Fact>
@@ -126,6 +132,7 @@ Public Class ChallanTests
         Assert.Empty(ds.Tables("Challan_OtherExpense").Rows)
         Assert.Equal(1, F.Challan_CheckRecordExist(Fy, 0, 0, "4", Comp))
         Assert.False(F.Challan_DeleteChallan(99, Comp, New BrasatiaException.BrasatiaException))
+        Assert.False(F.Challan_DeleteChallan(2, NoCompany, Done()))
     End Sub
 
 End Class

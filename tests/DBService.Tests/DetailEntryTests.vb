@@ -24,6 +24,14 @@ Public Class DetailEntryTests
         Return c
     End Function
 
+    Private Shared Function Claim(ByVal amount As Double) As Entity.Abatment_Amount
+        Dim a As New Entity.Abatment_Amount
+        a.ServiceDetail.ApplicableServicesID = 1 : a.ServiceDetail.SeviceType = 1 : a.ServiceDetail.EntrytypeID = 4
+        a.AllHeadsData.AllHeadsID = 47 : a.AllHeadsData.Amount = amount : a.AllHeadsData.MonthId = 6
+        a.AbatmentClaim.GrossAmount = amount : a.AbatmentClaim.TaxableAmount = amount / 3
+        Return a
+    End Function
+
     Private Function Bills(ByVal entryType As Integer) As DataRowCollection
         Return Facade.DetailEntry_DALCGetData(1, 1, Period, entryType, 47, Comp).Tables("ServiceDetail").Rows
     End Function
@@ -37,6 +45,16 @@ Public Class DetailEntryTests
         Dim gone As New Entity.GrAmt_ServiceProvied
         gone.PartyMaster.Id = rows(0)("PartyID") : gone.BillMaster.Id = rows(0)("BillID") : gone.ReceiptMaster.Id = rows(0)("RepID")
         gone.ServiceDetail.Id = rows(0)("serviceID") : gone.AllHeadsData.Id = rows(0)("AllheadId") : gone.GrossAmt_BillDetail.Id = rows(0)("GrossID")
+        Dim kept As New Entity.GrAmt_ServiceProvied
+        kept.PartyMaster.Id = rows(1)("PartyID") : kept.BillMaster.Id = rows(1)("BillID") : kept.ReceiptMaster.Id = rows(1)("RepID")
+        kept.ServiceDetail.Id = rows(1)("serviceID") : kept.AllHeadsData.Id = rows(1)("AllheadId") : kept.GrossAmt_BillDetail.Id = rows(1)("GrossID")
+        ' A wrong bill id stops the second entry after its party row: the whole batch stays.
+        gone.BillMaster.Id = 0
+        Assert.False(Facade.DetailEntry_DALC_Delete(New ArrayList From {kept, gone}, Comp, New BrasatiaException.BrasatiaException))
+        Assert.Equal({"Party 100", "Party 250"}, Bills(2).Cast(Of DataRow).Select(Function(r) r("Pname")))
+        gone.BillMaster.Id = rows(0)("BillID")
+        Assert.False(Facade.DetailEntry_DALC_Delete(New ArrayList From {gone}, NoCompany, Done()))
+        Assert.False(Facade.DetailEntry_DALC_Insert(New ArrayList From {Gross(1, 2)}, NoCompany, Done()))
         Assert.True(Facade.DetailEntry_DALC_Delete(New ArrayList From {gone}, Comp, New BrasatiaException.BrasatiaException))
         Assert.False(Facade.DetailEntry_DALC_Delete(New ArrayList From {gone}, Comp, New BrasatiaException.BrasatiaException))
         Assert.Equal("Party 250", Bills(2)(0)("Pname"))
@@ -57,6 +75,7 @@ Public Class DetailEntryTests
 
     <Fact>
     Public Sub DocumentEntriesAreWrittenReadAndDeletedByTheirBillDetailId()
+        Assert.False(Facade.DetailEntry_DALC_InsertDocEntry1(New ArrayList From {Gross(10, 3)}, NoCompany))
         Assert.True(Facade.DetailEntry_DALC_InsertDocEntry1(New ArrayList From {Gross(10, 3), Gross(20, 3)}, Comp))
         Dim rows As DataRowCollection = Facade.DetailEntry_DALCGetDataDocEntry1(1, 1, Period, 3, 47, Comp).Tables(0).Rows
         Assert.Equal({10.0, 20.0}, rows.Cast(Of DataRow).Select(Function(x) CDbl(x("amount"))))
@@ -67,19 +86,14 @@ Public Class DetailEntryTests
 
     <Fact>
     Public Sub AbatementClaimsAreWrittenReadAndDeleted()
-        Dim list As New ArrayList
-        For Each amount As Double In {1000, 2000}
-            Dim a As New Entity.Abatment_Amount
-            a.ServiceDetail.ApplicableServicesID = 1 : a.ServiceDetail.SeviceType = 1 : a.ServiceDetail.EntrytypeID = 4
-            a.AllHeadsData.AllHeadsID = 47 : a.AllHeadsData.Amount = amount : a.AllHeadsData.MonthId = 6
-            a.AbatmentClaim.GrossAmount = amount : a.AbatmentClaim.TaxableAmount = amount / 3
-            list.Add(a)
-        Next
+        Dim list As New ArrayList From {Claim(1000), Claim(2000)}
+        Assert.False(Facade.DetailEntry_DALC_InsertAbatment(list, NoCompany, Done()))
         Assert.True(Facade.DetailEntry_DALC_InsertAbatment(list, Comp, New BrasatiaException.BrasatiaException))
         Dim rows As DataRowCollection = Facade.DetailEntry_DALC_GetDataAbatment(1, 1, Period, 4, 47, Comp).Tables("AbatmentClaim").Rows
         Assert.Equal({1000.0, 2000.0}, rows.Cast(Of DataRow).Select(Function(x) CDbl(x("GrossAmount"))))
         Assert.True(Facade.DetailEntry_DALC_DeleteAbatment(rows(0)("AllheadiD"), rows(0)("serviceID"), rows(0)("abtid"), Comp, New BrasatiaException.BrasatiaException))
         Assert.False(Facade.DetailEntry_DALC_DeleteAbatment(rows(0)("AllheadiD"), rows(0)("serviceID"), rows(0)("abtid"), Comp, New BrasatiaException.BrasatiaException))
+        Assert.False(Facade.DetailEntry_DALC_DeleteAbatment(rows(1)("AllheadiD"), rows(1)("serviceID"), rows(1)("abtid"), NoCompany, Done()))
         Assert.Equal(1, Facade.DetailEntry_DALC_GetDataAbatment(1, 1, Period, 4, 47, Comp).Tables(0).Rows.Count)
     End Sub
 
@@ -91,6 +105,8 @@ Public Class DetailEntryTests
         Assert.Equal(100.0, rows(1)("ExciseAmount"))
         Assert.True(Facade.Cenvate_DALC_DeleteCenvat(rows(0)("CenvatID"), Comp, New BrasatiaException.BrasatiaException))
         Assert.False(Facade.Cenvate_DALC_DeleteCenvat(rows(0)("CenvatID"), Comp, New BrasatiaException.BrasatiaException))
+        Assert.False(Facade.Cenvate_DALC_DeleteCenvat(rows(1)("CenvatID"), NoCompany, Done()))
+        Assert.False(Facade.CenvatCredit_DALC_Insert(New ArrayList From {Cenvat(1)}, NoCompany, Done()))
         Assert.Equal(1, Facade.Cenvat_GetDataCenvat(1, Period, 5, Comp).Tables(0).Rows.Count)
     End Sub
 
@@ -101,6 +117,21 @@ Public Class DetailEntryTests
         Dim bad As Entity.CenvatCredit_BillDetailS = Cenvat(20)
         bad.CenvatCredit_BillDetail.Remarks = Nothing
         Assert.False(Facade.CenvatCredit_DALC_Insert(New ArrayList From {Cenvat(10), bad}, Comp, New BrasatiaException.BrasatiaException))
+        ' An entry whose first row fails, or whose row to update is missing, fails the batch too.
+        Dim noParty As Entity.GrAmt_ServiceProvied = Gross(200, 2), noSupplier As Entity.CenvatCredit_BillDetailS = Cenvat(30)
+        noParty.PartyMaster.PartyName = Nothing : noSupplier.PartyMaster.PartyName = Nothing
+        Assert.False(Facade.DetailEntry_DALC_Insert(New ArrayList From {Gross(150, 2), noParty, Gross(300, 2)}, Comp, New BrasatiaException.BrasatiaException))
+        Assert.False(Facade.DetailEntry_DALC_InsertDocEntry1(New ArrayList From {Gross(150, 2), noParty, Gross(300, 2)}, Comp))
+        Assert.False(Facade.CenvatCredit_DALC_Insert(New ArrayList From {Cenvat(25), noSupplier, Cenvat(40)}, Comp, New BrasatiaException.BrasatiaException))
+        Dim noClaim As Entity.Abatment_Amount = Claim(500)
+        noClaim.AllHeadsData.ReturnType = Nothing
+        Assert.False(Facade.DetailEntry_DALC_InsertAbatment(New ArrayList From {Claim(400), noClaim, Claim(600)}, Comp, New BrasatiaException.BrasatiaException))
+        Dim lostParty As Entity.GrAmt_ServiceProvied = Gross(400, 2), lostSupplier As Entity.CenvatCredit_BillDetailS = Cenvat(50)
+        lostParty.PartyMaster.Id = 9999 : lostSupplier.PartyMaster.Id = 9999
+        Assert.False(Facade.DetailEntry_DALC_Insert(New ArrayList From {Gross(350, 2), lostParty, Gross(500, 2)}, Comp, New BrasatiaException.BrasatiaException))
+        Assert.False(Facade.CenvatCredit_DALC_Insert(New ArrayList From {lostSupplier}, Comp, New BrasatiaException.BrasatiaException))
+        Assert.Equal(0, Bills(2).Count)
+        Assert.Equal(0, Facade.DetailEntry_DALC_GetDataAbatment(1, 1, Period, 4, 47, Comp).Tables(0).Rows.Count)
         Assert.Equal(0, Facade.Cenvat_GetDataCenvat(1, Period, 5, Comp).Tables(0).Rows.Count)
     End Sub
 

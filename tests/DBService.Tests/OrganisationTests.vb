@@ -37,6 +37,10 @@ Public Class OrganisationTests
         Assert.True(Facade.Assessee_Update(list, New BrasatiaException.BrasatiaException))
         Assert.Equal("Edited " & id, Row(id)("DisplayName"))
         Assert.Equal("clerk", Facade.Assessee_GetDataAssessee().Tables("Login").Select("Id = " & login)(0)("LoginName"))
+        Assert.False(WithoutOrganisationDatabase(Function() Facade.Assessee_Update(list, Done())))
+        ' A login that can't be written keeps the taxpayer as it was.
+        Assert.False(Facade.Assessee_Update(New ArrayList From {New Entity.Assessee With {.Id = id, .DisplayName = "Half " & id}, New Entity.Login With {.Id = login, .LoginName = Nothing}}, Done()))
+        Assert.Equal("Edited " & id, Row(id)("DisplayName"))
         CType(list(0), Entity.Assessee).Id = -1
         Assert.False(Facade.Assessee_Update(list, New BrasatiaException.BrasatiaException))
     End Sub
@@ -52,6 +56,7 @@ Public Class OrganisationTests
         Assert.Equal(1, Facade.UpdateDatabase_Assessee(other))
         Assert.Empty(Facade.BackUp_GetDataAssessee().Tables("Assessee").Select("Id = " & other))
         Assert.Equal(0, Facade.UpdateDatabase_Assessee(-1))
+        Assert.False(Facade.Assessee_DeleteAssessee(-1, New BrasatiaException.BrasatiaException))
     End Sub
 
     <Fact>
@@ -70,6 +75,7 @@ Public Class OrganisationTests
         Assert.Equal("P1", Facade.GetDataConstitution().Tables("AccountingCode").Select("ID = " & code.Id)(0)("Penalty"))
         code.Id = -1
         Assert.False(Facade.DALC_InsertAccount(New ArrayList From {code}, New BrasatiaException.BrasatiaException))
+        Assert.False(WithoutOrganisationDatabase(Function() Facade.DALC_InsertAccount(New ArrayList From {New Entity.AccountingCode}, Done())))
     End Sub
 
     <Fact>
@@ -78,6 +84,11 @@ Public Class OrganisationTests
         Dim id As Integer = Facade.AssesseeInsert(list, New BrasatiaException.BrasatiaException)
         Assert.Equal("Registered Public Limited Company", Facade.BackUp_GetDataAssessee().Tables("Assessee").Select("Id = " & id)(0)("ContiName"))
         Assert.False(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Database", "Comp" & id & ".mdb")))
+        Assert.Equal(0, WithoutOrganisationDatabase(Function() Facade.AssesseeInsert(list, Done())))
+        Dim ex As BrasatiaException.BrasatiaException = Done()
+        Dim lost As Integer = Facade.AssesseeInsert(New ArrayList From {New Entity.Assessee With {.DisplayName = "No login"}, New Entity.Login With {.LoginName = Nothing}, New Entity.AsseesseeLogin}, ex)
+        Assert.Equal("Failed", ex.Message)
+        Assert.Empty(Facade.BackUp_GetDataAssessee().Tables("Assessee").Select("Id = " & lost))
     End Sub
 
     <Fact>
@@ -103,6 +114,7 @@ Public Class OrganisationTests
         Assert.Equal({id, 2}, {rows(0)("id"), rows(0)("DataEntryType")}.Select(Function(v) CInt(v)))
         Assert.Equal(1, rows.Count)
         Assert.False(Facade.Setting_Insert(New ArrayList From {New Entity.SettingMaster With {.Id = id + 1}}, comp, New BrasatiaException.BrasatiaException))
+        Assert.False(Facade.Setting_Insert(New ArrayList From {New Entity.SettingMaster With {.FYear = 2008}}, NoCompany, Done()))
     End Sub
 
     <Fact>

@@ -30,6 +30,7 @@ Public Class PremiseTests
         Dim d As DataSet = Facade.Premise_GetPremiseDetail(id, comp)
         Assert.Equal(2, d.Tables("ApplicableServices").Rows.Count)
         Assert.Equal(2, d.Tables("ExemptionNotificationNo").Select("ApplicableServicesID = " & d.Tables("ApplicableServices").Select("ServiceID = 5")(0)("ID")).Length)
+        Assert.False(Facade.Permisses_Insert(Parts(), New ArrayList, NoCompany, Done()))
     End Sub
 
     <Fact>
@@ -39,6 +40,11 @@ Public Class PremiseTests
         Assert.False(Facade.Permisses_Insert(Parts(), New ArrayList From {Service(5, "1/2006"), Service(7, CStr(Nothing))}, comp, ex))
         Assert.Equal("Failed", ex.Message)
         Assert.Empty(Facade.Premise_GetPremiseforReport(1, comp).Tables("Address").Rows)
+        ' So is one whose service comes with no notification list at all.
+        Dim unlisted As Entity.ApplicableServices = Service(7)
+        unlisted.NOTIFICATION_NUMBERS = Nothing
+        Assert.False(Facade.Permisses_Insert(Parts(), New ArrayList From {Service(5, "1/2006"), unlisted}, comp, ex))
+        Assert.Empty(Facade.Premise_GetPremisesList(comp).Tables(0).Rows)
     End Sub
 
     <Fact>
@@ -59,6 +65,12 @@ Public Class PremiseTests
         Assert.Equal(1, d.Tables("ApplicableServices").Select("ServiceID = 5")(0)("isServiceReceiver"))
         Assert.Equal({"1/2006-A", "6/2005"}, d.Tables("ExemptionNotificationNo").Select("ApplicableServicesID = " & old.Id, "NotifcationNo").Select(Function(r) r("NotifcationNo")))
         Assert.Equal("25/2012", d.Tables("ExemptionNotificationNo").Select("ApplicableServicesID > " & old.Id)(0)("NotifcationNo"))
+        Assert.False(Facade.Permisses_Update(parts, New ArrayList, NoCompany, Done()))
+        ' A service that can't be written fails the edit instead of being passed over.
+        old.PA_ORDER_NO = Nothing
+        CType(parts(1), Entity.Address).City = "Nagpur"
+        Assert.False(Facade.Permisses_Update(parts, New ArrayList From {old}, comp, New BrasatiaException.BrasatiaException))
+        Assert.Equal("Mumbai", Facade.Premise_GetPremiseDetail(id, comp).Tables("Address").Rows(0)("City"))
     End Sub
 
     <Fact>
@@ -105,12 +117,14 @@ Public Class PremiseTests
         Assert.True(Facade.Premise_DeleteRec(id, comp))
         Assert.False(Facade.Premise_CheckPremiseExist(FY, comp))
         Assert.False(Facade.Premise_DeleteRec(id + 1, comp))
+        Assert.False(Facade.Premise_DeleteRec(id, NoCompany))
     End Sub
 
     <Fact>
     Public Sub DeletingAServiceTakesItsNotifications()
         Dim comp As Integer, id As Integer = AddPremise(comp, Service(5, "1/2006", "12/2003"))
         Dim sid As Integer = Facade.Premise_GetPremiseDetail(id, comp).Tables("ApplicableServices").Rows(0)("ID")
+        Assert.False(Facade.Premise_DeleteServiceRec(sid, NoCompany, Done()))
         Assert.True(Facade.Premise_DeleteServiceRec(sid, comp, New BrasatiaException.BrasatiaException))
         Dim d As DataSet = Facade.Premise_GetPremiseDetail(id, comp)
         Assert.Empty(d.Tables("ApplicableServices").Rows)
@@ -123,6 +137,11 @@ Public Class PremiseTests
         Dim ids = Facade.Premise_GetPremiseDetail(id, comp).Tables("ExemptionNotificationNo").Rows.Cast(Of DataRow).Select(Function(r) r("ID")).ToArray
         Assert.True(Facade.Premise_DeleteNotification(ids(0), comp))
         Assert.False(Facade.Premise_DeleteNotification(ids(0), comp))
+        Assert.False(Facade.Premise_DeleteNotification(ids(1), NoCompany))
+        ' One id already gone keeps the others of the list.
+        Assert.False(Facade.Premise_DeleteNotificationAll(New ArrayList From {ids(0), ids(1)}, comp))
+        Assert.Equal(2, Facade.Premise_GetPremiseDetail(id, comp).Tables("ExemptionNotificationNo").Rows.Count)
+        Assert.False(Facade.Premise_DeleteNotificationAll(New ArrayList From {ids(1)}, NoCompany))
         Assert.True(Facade.Premise_DeleteNotificationAll(New ArrayList From {ids(1), ids(2)}, comp))
         Assert.Empty(Facade.Premise_GetPremiseDetail(id, comp).Tables("ExemptionNotificationNo").Rows)
     End Sub

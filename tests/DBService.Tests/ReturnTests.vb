@@ -13,11 +13,12 @@ Public Class ReturnTests
         Assert.True(F.Permisses_Insert(prem, New ArrayList From {New Entity.ApplicableServices With {.ServiceID = 5}}, Comp, Ex()))
     End Sub
 
-    ''' <summary>Heads 47 and 120 (with a challan), a memorandum, two documents as revision (id, sr); prevId -1: an original.</summary>
-    Private Function Save(ByVal period As String, ByVal id As Integer, ByVal sr As Integer, ByVal prevId As Integer, ByVal prevSr As Integer) As Boolean
+    ''' <summary>Heads 47 and 120 (with a challan, unless told), a memorandum (unless told), two documents as revision (id, sr); prevId -1: an original.</summary>
+    Private Function Save(ByVal period As String, ByVal id As Integer, ByVal sr As Integer, ByVal prevId As Integer, ByVal prevSr As Integer, Optional ByVal challan As Boolean = True, Optional ByVal memorandum As Boolean = True) As Boolean
         Dim m As Integer = CInt(period.Split(","c)(0)), t As String = If(sr = 0, "o", "r")
-        Dim heads As New ArrayList From {New Entity.AllServiceData With {.AssesseeForFyearID = 1, .AllHeadsID = 47, .Amount = 100, .MonthId = m, .ReturnType = t, .RevisedId = id, .RevisedSr = sr}, New Entity.AllServiceData With {.AssesseeForFyearID = 1, .AllHeadsID = 120, .Amount = 12, .MonthId = m, .ReturnType = t, .RevisedId = id, .RevisedSr = sr}}
+        Dim heads As New ArrayList From {New Entity.AllServiceData With {.AssesseeForFyearID = 1, .AllHeadsID = 47, .Amount = 100, .MonthId = m, .ReturnType = t, .RevisedId = id, .RevisedSr = sr}, New Entity.AllServiceData With {.AssesseeForFyearID = 1, .AllHeadsID = If(challan, 120, 48), .Amount = 12, .MonthId = m, .ReturnType = t, .RevisedId = id, .RevisedSr = sr}}
         Dim memo As New ArrayList From {New Entity.Assessment_MEMORANDUM With {.AssesseeForFyearID = 1, .FlagC1 = If(period = H1, "H1", "H2"), .ReturnType = t, .RevisedId = id, .RevisedSr = sr}}
+        If Not memorandum Then memo.Clear()
         Dim docs As New ArrayList From {New Entity.Document_Details With {.AssesseeForFyearID = 1, .Pay_Month = m, .DocumentNo = "D1", .RevisedId = id, .RevisedSr = sr}, New Entity.Document_Details With {.AssesseeForFyearID = 1, .Pay_Month = m + 1, .DocumentNo = "D2", .RevisedId = id, .RevisedSr = sr}}
         Return F.St3Returns_Insert(1, period, prevId, prevSr, heads, New ArrayList From {New Entity.AllServiceAttributesData With {.HeadAttributesID = 3}, New Entity.AllServiceAttributesData},
             memo, New ArrayList From {New Entity.AdvPayment_ChallanDetail With {.ChallanNo = "C1", .RevisedId = id, .RevisedSr = sr}}, docs, New ArrayList, Comp, Ex())
@@ -37,8 +38,12 @@ Public Class ReturnTests
 
     <Fact>
     Public Sub SavingAReturnWritesHeadsChallanMemorandumAndDocuments()
+        Assert.False(Save(H1, 0, 0, -1, 0, memorandum:=False))
+        Assert.Equal({0, 0, 0, 0}, Counts(Read(H1, 0, 0, 1), Parts))
         Assert.True(Save(H1, 0, 0, -1, 0))
         Assert.Equal({2, 1, 1, 2}, Counts(Read(H1, 0, 0, 1), Parts))
+        Dim none As New ArrayList
+        Assert.False(F.St3Returns_Insert(1, H1, -1, 0, none, none, none, none, none, none, NoCompany, Done()))
     End Sub
 
     <Fact>
@@ -60,9 +65,22 @@ Public Class ReturnTests
         Next
         Dim ch As DataRow = ds.Tables("AdvPayment_ChallanDetail").Rows(0), memo As New Entity.Assessment_MEMORANDUM With {.Id = ds.Tables("Assessment_MEMORANDUM").Rows(0)("ID"), .AssesseeForFyearID = 1, .FlagC1 = "H1", .ReturnType = "o", .Place = "Pune"}
         Dim doc As New Entity.Document_Details With {.Id = ds.Tables("Document_Details").Rows(0)("Id"), .AssesseeForFyearID = 1, .Pay_Month = 4, .DocumentNo = "D9"}
-        Assert.True(F.St3Returns_Update(heads, New ArrayList From {memo}, New ArrayList From {New Entity.AllServiceAttributesData, New Entity.AllServiceAttributesData}, New ArrayList From {New Entity.AdvPayment_ChallanDetail With {.Id = ch("Id"), .AllServiceDataID = ch("AllServiceDataID"), .ChallanNo = "C9"}}, New ArrayList From {doc}, Comp, Ex()))
+        Dim attrs As New ArrayList From {New Entity.AllServiceAttributesData, New Entity.AllServiceAttributesData, New Entity.AllServiceAttributesData With {.HeadAttributesID = 3}}
+        Dim challans As New ArrayList From {New Entity.AdvPayment_ChallanDetail With {.Id = ch("Id"), .AllServiceDataID = ch("AllServiceDataID"), .ChallanNo = "C9"}}
+        ' Without its memorandum the edit is not saved at all.
+        Assert.False(F.St3Returns_Update(heads, New ArrayList, attrs, challans, New ArrayList From {doc}, Comp, Ex()))
+        Assert.Equal(100.0, Read(H1, 0, 0, 1).Tables("AllServiceData").Rows(0)("Amount"))
+        ' A head with Id 0 is a new one.
+        heads.Add(New Entity.AllServiceData With {.AssesseeForFyearID = 1, .AllHeadsID = 48, .Amount = 7, .MonthId = 4, .ReturnType = "o"})
+        Assert.True(F.St3Returns_Update(heads, New ArrayList From {memo}, attrs, challans, New ArrayList From {doc}, Comp, Ex()))
         ds = Read(H1, 0, 0, 1)
-        Assert.Equal("5 5 C9 Pune D9", String.Join(" ", ds.Tables("AllServiceData").Rows(0)("Amount"), ds.Tables("AllServiceData").Rows(1)("Amount"), ds.Tables("AdvPayment_ChallanDetail").Rows(0)("ChallanNo"), ds.Tables("Assessment_MEMORANDUM").Rows(0)("Place"), ds.Tables("Document_Details").Rows(0)("DocumentNo")))
+        Assert.Equal("5 5 7 C9 Pune D9", String.Join(" ", ds.Tables("AllServiceData").Rows(0)("Amount"), ds.Tables("AllServiceData").Rows(1)("Amount"), ds.Tables("AllServiceData").Rows(2)("Amount"), ds.Tables("AdvPayment_ChallanDetail").Rows(0)("ChallanNo"), ds.Tables("Assessment_MEMORANDUM").Rows(0)("Place"), ds.Tables("Document_Details").Rows(0)("DocumentNo")))
+        Assert.False(F.St3Returns_Update(heads, New ArrayList From {memo}, attrs, challans, New ArrayList From {doc}, NoCompany, Done()))
+        ' A memorandum that can't be written keeps the whole edit out.
+        memo.Place = Nothing
+        CType(heads(0), Entity.AllServiceData).Amount = 8
+        Assert.False(F.St3Returns_Update(heads, New ArrayList From {memo}, attrs, challans, New ArrayList From {doc}, Comp, Ex()))
+        Assert.Equal(5.0, Read(H1, 0, 0, 1).Tables("AllServiceData").Rows(0)("Amount"))
     End Sub
 
     <Fact>
@@ -73,6 +91,7 @@ Public Class ReturnTests
         Assert.Equal(1, Read(H1, 0, 0, 1).Tables("Document_Details").Rows.Count)
         Assert.False(F.St3Return_DALC_Delete(id, Comp, e))
         Assert.Equal("Failed", e.Message)
+        Assert.False(F.St3Return_DALC_Delete(Read(H1, 0, 0, 1).Tables("Document_Details").Rows(0)("Id"), NoCompany, Done()))
     End Sub
 
     <Fact>
@@ -91,9 +110,23 @@ Public Class ReturnTests
     <Fact>
     Public Sub PerServiceHeadsAreSavedReadEditedAndRevised()
         Dim e = Ex(), attrs As New ArrayList From {New Entity.AllHeadsAttributesData With {.HeadAttributesID = 2}}
+        ' Two heads with one attribute row between them: neither is kept.
+        Dim two As ArrayList = Head(0, 400, 0)
+        two.AddRange(Head(0, 450, 0))
+        Assert.False(F.St3_Services_Insert(1, 1, H1, False, 0, 0, two, attrs, Comp, e))
+        Assert.Empty(F.St3_Services_GetData(1, 1, H1, 0, 0, Comp).Tables("AllHeadsData").Rows)
         Assert.True(F.St3_Services_Insert(1, 1, H1, False, 0, 0, Head(0, 500, 0), attrs, Comp, e))
+        Assert.False(F.St3_Services_Insert(1, 1, H1, False, 0, 0, Head(0, 500, 0), attrs, NoCompany, Done()))
         Dim row As DataRow = F.St3_Services_GetData(1, 1, H1, 0, 0, Comp).Tables("AllHeadsData").Rows(0)
         Assert.True(F.St3_Services_Update(Head(row("ID"), 600, 0), Comp, e))
+        Assert.False(F.St3_Services_Update(Head(row("ID"), 650, 0), NoCompany, Done()))
+        ' An item that is no head, after one that updated: the update is not kept.
+        Dim stray As ArrayList = Head(row("ID"), 650, 0)
+        stray.Add("no head")
+        Assert.False(F.St3_Services_Update(stray, Comp, e))
+        stray(1) = Head(0, 650, 0)(0)
+        CType(stray(1), Entity.AllHeadsData).ReturnType = Nothing
+        Assert.False(F.St3_Services_Update(stray, Comp, e))
         Assert.Equal(600.0, CDbl(F.St3_Services_GetData(1, 1, H1, 0, 0, Comp).Tables("AllHeadsData").Rows(0)("Amount")))
         Assert.True(F.St3_Services_Insert(1, 1, H1, True, 0, 0, Head(0, 700, 1), attrs, Comp, e))
         Assert.Equal({"0:0", "1:1"}, F.St3_Services_GetRevisedInfo(1, 1, H1, Comp).Tables("AllHeadsData").Rows.Cast(Of DataRow).Select(Function(r) r("RevisedSr") & ":" & r("IsLatest")))
@@ -102,7 +135,9 @@ Public Class ReturnTests
     <Fact>
     Public Sub RevisionRecordsAreSavedAndChecked()
         Save(H1, 0, 0, -1, 0)
-        Assert.True(F.InsertRevise(New ArrayList From {New Entity.Revice_Information With {.ReviceReciptNo = "R1", .AssesseeForFyearID = 1, .MonthId = "H1", .ReviceSrNo = 1}}, Comp, Ex()))
+        Dim revise As New ArrayList From {New Entity.Revice_Information With {.ReviceReciptNo = "R1", .AssesseeForFyearID = 1, .MonthId = "H1", .ReviceSrNo = 1}}
+        Assert.False(F.InsertRevise(revise, NoCompany, Done()))
+        Assert.True(F.InsertRevise(revise, Comp, Ex()))
         Assert.Equal({1, 2}, Counts(F.CheckReviceData(1, Comp, H1), "Revice_Information", "AllServiceData"))
         Save(H1, 1, 1, 0, 0)
         Assert.Equal(1, CInt(F.Revice_GetdataRevised(1, 1, "H1", Comp).Tables("Assessment_MEMORANDUM").Rows(0)("RevisedSr")))
@@ -116,6 +151,10 @@ Public Class ReturnTests
         Dim ds As DataSet = F.St3Returns_GetDataRevices(1, Comp, H1, 1)
         Dim heads As New ArrayList(ds.Tables("AllServiceData").Rows.Cast(Of DataRow).Select(Function(r) New Entity.AllServiceData With {.Id = r("ID")}).ToList)
         Dim docs As New ArrayList(ds.Tables("Document_Details").Rows.Cast(Of DataRow).Select(Function(r) New Entity.Document_Details With {.Id = r("Id")}).ToList)
+        ' Lists in the wrong places fail after the heads were flagged: nothing is kept.
+        Assert.False(F.St3Returns_UpdateRevice(heads, docs, New ArrayList, docs, New ArrayList, Comp, Ex()))
+        Assert.Equal({2, 1, 2}, Counts(Read(H1, 1, 1, 1), "AllServiceData", "Assessment_MEMORANDUM", "Document_Details"))
+        Assert.False(F.St3Returns_UpdateRevice(heads, New ArrayList, New ArrayList, docs, New ArrayList, NoCompany, Done()))
         Assert.True(F.St3Returns_UpdateRevice(heads, New ArrayList From {New Entity.Assessment_MEMORANDUM With {.Id = ds.Tables("Assessment_MEMORANDUM").Rows(0)("ID")}}, New ArrayList, docs, New ArrayList, Comp, Ex()))
         Assert.Equal({0, 0, 0}, Counts(Read(H1, 1, 1, 1), "AllServiceData", "Assessment_MEMORANDUM", "Document_Details"))
         Assert.Equal({2, 1, 2}, Counts(Read(H1, 1, 1, 0), "AllServiceData", "Assessment_MEMORANDUM", "Document_Details"))
@@ -129,6 +168,10 @@ Public Class ReturnTests
         Assert.Equal({0, 0, 0, 0}, Counts(Read(H1, 0, 0, 1), Parts))
         Assert.Equal({2, 1, 1, 2}, Counts(Read(H1, 0, 0, 0), Parts))
         Assert.Equal({2, 1, 1, 2}, Counts(Read(H1, 1, 1, 1), Parts))
+        ' A return with no advance-payment challan can be revised too.
+        Save(H2, 0, 0, -1, 0, challan:=False)
+        Assert.True(Save(H2, 1, 1, 0, 0, challan:=False))
+        Assert.Equal({0, 0}, Counts(Read(H2, 0, 0, 1), "AllServiceData", "Assessment_MEMORANDUM"))
     End Sub
 
     <Fact>
