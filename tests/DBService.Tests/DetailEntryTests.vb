@@ -32,6 +32,14 @@ Public Class DetailEntryTests
         Return a
     End Function
 
+    ''' <summary>An entry that points at the rows of one line that Bills read.</summary>
+    Private Shared Function Saved(ByVal r As DataRow) As Entity.GrAmt_ServiceProvied
+        Dim g As New Entity.GrAmt_ServiceProvied
+        g.PartyMaster.Id = r("PartyID") : g.BillMaster.Id = r("BillID") : g.ReceiptMaster.Id = r("RepID")
+        g.ServiceDetail.Id = r("serviceID") : g.AllHeadsData.Id = r("AllheadId") : g.GrossAmt_BillDetail.Id = r("GrossID")
+        Return g
+    End Function
+
     Private Function Bills(ByVal entryType As Integer) As DataRowCollection
         Return Facade.DetailEntry_DALCGetData(1, 1, Period, entryType, 47, Comp).Tables("ServiceDetail").Rows
     End Function
@@ -42,12 +50,7 @@ Public Class DetailEntryTests
         Dim rows As DataRowCollection = Bills(2)
         Assert.Equal({"Party 100", "Party 250"}, rows.Cast(Of DataRow).Select(Function(r) r("Pname")))
         Assert.Equal(250.0, rows(1)("amount"))
-        Dim gone As New Entity.GrAmt_ServiceProvied
-        gone.PartyMaster.Id = rows(0)("PartyID") : gone.BillMaster.Id = rows(0)("BillID") : gone.ReceiptMaster.Id = rows(0)("RepID")
-        gone.ServiceDetail.Id = rows(0)("serviceID") : gone.AllHeadsData.Id = rows(0)("AllheadId") : gone.GrossAmt_BillDetail.Id = rows(0)("GrossID")
-        Dim kept As New Entity.GrAmt_ServiceProvied
-        kept.PartyMaster.Id = rows(1)("PartyID") : kept.BillMaster.Id = rows(1)("BillID") : kept.ReceiptMaster.Id = rows(1)("RepID")
-        kept.ServiceDetail.Id = rows(1)("serviceID") : kept.AllHeadsData.Id = rows(1)("AllheadId") : kept.GrossAmt_BillDetail.Id = rows(1)("GrossID")
+        Dim gone As Entity.GrAmt_ServiceProvied = Saved(rows(0)), kept As Entity.GrAmt_ServiceProvied = Saved(rows(1))
         ' A wrong bill id stops the second entry after its party row: the whole batch stays.
         gone.BillMaster.Id = 0
         Assert.False(Facade.DetailEntry_DALC_Delete(New ArrayList From {kept, gone}, Comp, New BrasatiaException.BrasatiaException))
