@@ -75,15 +75,15 @@ Public Class Challan_DALC
                                                 For Each Ch_OtherExpense As Challan_OtherExpense In ChallanDetail.OtherExpense
                                                     ' Expense rows without an ID are new and get
                                                     ' inserted; the rest are updated in place.
-                                                    If Ch_OtherExpense.ID = Nothing Then
-                                                        If InsertTable(Ch_OtherExpense, con, "Challan_OtherExpense") = Nothing Then
+                                                    If Ch_OtherExpense.ID = 0 Then
+                                                        If InsertTable(Ch_OtherExpense, con, "Challan_OtherExpense") = 0 Then
                                                             webex.Message = "Failed"
                                                         End If
                                                     Else
                                                         cmdChallan = New OleDb.OleDbCommand
                                                         If DatabaseSetup.GetUpdateQuery(Ch_OtherExpense, cmdChallan, "Challan_OtherExpense") Then
                                                             ' An update that changes no row counts as failure.
-                                                            If con.ExecuteNonQuery(cmdChallan) = Nothing Then
+                                                            If con.ExecuteNonQuery(cmdChallan) = 0 Then
                                                                 webex.Message = "Failed"
                                                             End If
                                                         Else
@@ -172,8 +172,8 @@ Public Class Challan_DALC
                                         Ch_OtherExpense.ChallanId = lngChallanId
                                         ' Only expense rows without an ID are inserted; rows that
                                         ' already have one are left as they are.
-                                        If Ch_OtherExpense.ID = Nothing Then
-                                            If InsertTable(Ch_OtherExpense, con, "Challan_OtherExpense") = Nothing Then
+                                        If Ch_OtherExpense.ID = 0 Then
+                                            If InsertTable(Ch_OtherExpense, con, "Challan_OtherExpense") = 0 Then
                                                 webex.Message = "Failed"
                                             End If
                                         End If
@@ -224,13 +224,13 @@ Public Class Challan_DALC
     ''' </summary>
     Private Function InsertTable(ByVal objEntity As Entity_BaseClass, ByRef con As ConClass, ByVal TableName As String) As Integer
         Dim command As New OleDb.OleDbCommand
-        Dim lngInsertId As Integer = Nothing
+        Dim lngInsertId As Integer = 0
         If DatabaseSetup.GetInsertQuery(objEntity, command, TableName) Then
-            If con.ExecuteNonQuery(command) > Nothing Then
+            If con.ExecuteNonQuery(command) > 0 Then
                 ' Read right after the insert, on the same connection and transaction that did the
                 ' insert.
                 lngInsertId = DatabaseSetup.GetNewInsertedID(con, TableName)
-                If lngInsertId = Nothing Then
+                If lngInsertId = 0 Then
                     webex.DatabaseError = "Invalid Inserted ID of " & TableName
                     webex.Message = "Failed"
                 End If
@@ -383,7 +383,7 @@ Public Class Challan_DALC
     Public Function CheckRecordExist(ByVal AssesseeForFyearID As Integer, ByVal RevisedID As Integer, ByVal RevisedSr As Integer, ByVal Period As String) As Integer
         Dim con As New ConClass(mdl_dbname)
         Dim Command As OleDb.OleDbCommand
-        Dim RecordCnt As Integer = Nothing
+        Dim RecordCnt As Integer = 0
         Try
             If con.Open Then
                 Command = New OleDb.OleDbCommand
@@ -407,7 +407,7 @@ Public Class Challan_DALC
     ''' </summary>
     Public Function GetMaxRevised_SR(ByVal AssesseeForFyearID As Integer, ByVal Period As String) As Integer
         Dim con As New ConClass(mdl_dbname)
-        Dim lngRevisedSr As Integer = Nothing
+        Dim lngRevisedSr As Integer = 0
         Dim Command As OleDb.OleDbCommand
         Try
             If con.Open Then
@@ -479,8 +479,8 @@ Public Class Challan_DALC
                                     webex.Message = "Success"
                                     For Each Ch_OtherExpense As Challan_OtherExpense In ChallanDetail.OtherExpense
                                         Ch_OtherExpense.ChallanId = lngChallanId
-                                        If Ch_OtherExpense.ID = Nothing Then
-                                            If InsertTable(Ch_OtherExpense, con, "Challan_OtherExpense") = Nothing Then
+                                        If Ch_OtherExpense.ID = 0 Then
+                                            If InsertTable(Ch_OtherExpense, con, "Challan_OtherExpense") = 0 Then
                                                 webex.Message = "Failed"
                                             End If
                                         End If
@@ -512,9 +512,9 @@ Public Class Challan_DALC
             ' A negative RevisedID skips the IsLatest step, while 0 and above run it. The step
             ' uses the same open transaction, so its update is committed or rolled back together
             ' with the inserts above.
-            If RevisedID >= Nothing Then
+            If RevisedID >= 0 Then
                 If webex.Message = "Success" Then
-                    Dim lngLatest As Integer = Nothing
+                    Dim lngLatest As Integer = 0
                     Dim cmdLatestChallan = New OleDb.OleDbCommand
                     Dim dsLatestChallan As DataSet
                     cmdLatestChallan = New OleDb.OleDbCommand
@@ -527,7 +527,7 @@ Public Class Challan_DALC
                     If Not dsLatestChallan Is Nothing Then
                         If Not dsLatestChallan.Tables("Challan") Is Nothing Then
                             ' Builds the IN list without a trailing comma; ids 7 and 9 give "7,9".
-                            For i As Integer = Nothing To dsLatestChallan.Tables("Challan").Rows.Count - 1
+                            For i As Integer = 0 To dsLatestChallan.Tables("Challan").Rows.Count - 1
                                 If i = dsLatestChallan.Tables("Challan").Rows.Count - 1 Then
                                     LatestChallanID = LatestChallanID & dsLatestChallan.Tables("Challan").Rows(i).Item("Id")
                                 Else
@@ -538,7 +538,7 @@ Public Class Challan_DALC
                             Next
                             ' Skipped when no rows matched, since an empty IN list is not valid
                             ' SQL.
-                            If dsLatestChallan.Tables("Challan").Rows.Count > Nothing Then
+                            If dsLatestChallan.Tables("Challan").Rows.Count > 0 Then
                                 cmdLatestChallan = New OleDb.OleDbCommand
                                 cmdLatestChallan.CommandType = CommandType.Text
                                 cmdLatestChallan.CommandText = "Update Challan Set IsLatest = @IsLatest Where ID in (" & LatestChallanID & ")"
@@ -548,7 +548,7 @@ Public Class Challan_DALC
                                 cmdLatestChallan.Parameters.Add(DatabaseSetup.AddParameter("@IsLatest", lngLatest, OleDb.OleDbType.Integer))
                                 ' Zero rows updated counts as failure and rolls back the whole
                                 ' batch, inserts included.
-                                If con.ExecuteNonQuery(cmdLatestChallan) = Nothing Then
+                                If con.ExecuteNonQuery(cmdLatestChallan) = 0 Then
                                     webex.Message = "Failed"
                                 End If
                             End If
