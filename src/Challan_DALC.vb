@@ -517,7 +517,6 @@ Public Class Challan_DALC
                     Dim lngLatest As Integer = 0
                     Dim cmdLatestChallan = New OleDb.OleDbCommand
                     Dim dsLatestChallan As DataSet
-                    cmdLatestChallan = New OleDb.OleDbCommand
                     ' Gathers every live challan for this assessee, RevisedID, RevisedSr and
                     ' period, including rows just inserted above if they carry those values.
                     alQuery.Add("Select Id From Challan Where delFlag = 0 And  ApplicableServicesID in (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And RevisedId = " & RevisedID & " And RevisedSr = " & RevisedSr & " And  Month_QrtId in ( " & ToIdList(Period) & ")")

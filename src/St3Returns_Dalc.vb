@@ -183,7 +183,7 @@ Public Class St3Returns_Dalc
                 If webex.Message = "Success" Then
 
                     Dim IsLatest As Integer = 0
-                    Dim cmd As Object = New OleDb.OleDbCommand
+                    Dim cmd As OleDb.OleDbCommand
 
                     cmd = New OleDb.OleDbCommand
 
@@ -414,7 +414,7 @@ Public Class St3Returns_Dalc
     ''' </summary>
     Private Function InsertTable(ByVal objEntity As Entity.Entity_BaseClass, ByRef con As ConClass, ByVal TableName As String) As Integer
 
-        Dim cmd As Object = New OleDb.OleDbCommand
+        Dim cmd As New OleDb.OleDbCommand
         Dim HeadID As Integer = 0
 
         If GetInsertQuery(objEntity, cmd, TableName) Then
@@ -443,7 +443,7 @@ Public Class St3Returns_Dalc
     ''' </summary>
     Private Function InsertTable1(ByVal objEntity As Entity.Entity_BaseClass, ByRef con As ConClass, ByVal TableName As String) As Integer
 
-        Dim cmd As Object = New OleDb.OleDbCommand
+        Dim cmd As New OleDb.OleDbCommand
         Dim HeadID As Integer = 0
 
         If GetInsertQuery(objEntity, cmd, TableName) Then

@@ -71,9 +71,8 @@ Public Class St3_Services_DALC
             ' rolled back.
             If UpdateSetNLatest = True Then
                 If webex.Message = "Success" Then
-                    Dim cmd As Object
+                    Dim cmd As OleDb.OleDbCommand
                     Dim IsLatest As Integer = 0
-                    cmd = New OleDb.OleDbCommand
                     cmd = New OleDb.OleDbCommand
                     cmd.CommandType = CommandType.Text
                     cmd.CommandText = "Update AllHeadsData Set IsLatest = @IsLatest Where MonthId in ( " & ToIdList(Period) & " ) And RevisedId = @ReviseID and RevisedSr = @ReviseSr And ApplicableServicesID = @ApplicableServicesID And ServiceType = @ServiceType"
