@@ -100,7 +100,7 @@ Imports Entity
                 Return False
             End If
         Catch ex As Exception
-            webex.DatabaseError = ex.Message.ToString
+            webex.DatabaseError = ex.Message
             CreateNewComp = False
             webex.Message = "Failed"
         End Try

@@ -260,7 +260,7 @@ Public Class CenvatCredit_DALC
         End Try
         ' In Visual Basic True converts to -1, so success returns -1.0 and failure 0.0. Test for
         ' non-zero rather than for 1.
-        Return CType(status, Integer)
+        Return status
 
     End Function
 

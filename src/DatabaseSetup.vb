@@ -43,7 +43,7 @@ Public Class DatabaseSetup
         Dim ChrQuery As New StringBuilder()
         Dim ChrValue As New StringBuilder()
         Dim Cnt As Integer
-        Dim WEx As BrasatiaException.BrasatiaException = CType(BrasatiaException.BrasatiaException.getObject(), BrasatiaException.BrasatiaException)
+        Dim WEx As BrasatiaException.BrasatiaException = BrasatiaException.BrasatiaException.getObject()
         'For Checking the NULL Values
         Dim tmpObj As Object
         ChrQuery.Append("INSERT INTO " + TableName + " ( ")
@@ -100,7 +100,7 @@ Public Class DatabaseSetup
             ChrValue = Nothing
         Catch ex As Exception
             Result = False
-            WEx.DatabaseError = ex.Message.ToString
+            WEx.DatabaseError = ex.Message
             WEx.Message = "Failed"
         End Try
         Return Result
@@ -126,7 +126,7 @@ Public Class DatabaseSetup
         Dim ChrQUpdate As New StringBuilder()
         Dim ChrQValue As New StringBuilder()
         Dim Cnt, Id As Integer
-        Dim WEx As BrasatiaException.BrasatiaException = CType(BrasatiaException.BrasatiaException.getObject(), BrasatiaException.BrasatiaException)
+        Dim WEx As BrasatiaException.BrasatiaException = BrasatiaException.BrasatiaException.getObject()
         Dim tmpObj As Object
 
         ChrQUpdate.Append("UPDATE " + TableName + " Set ")
@@ -168,7 +168,7 @@ Public Class DatabaseSetup
             ChrQUpdate = Nothing
         Catch ex As Exception
             Result = False
-            WEx.DatabaseError = ex.Message.ToString
+            WEx.DatabaseError = ex.Message
             WEx.Message = "Failed"
         End Try
         Return Result
