@@ -61,7 +61,6 @@ Public Class BackupRestore_DALC
         Dim status As Boolean = True
         Dim AsseesseeId As Integer
         Dim AsseeseLoginId As Integer
-        Dim ldl_NewInsertedID As Integer
         Dim AssesseeID As Entity.Assessee
         Dim LoginID As Entity.Login
         Dim AsseeLoignId As Entity.AsseesseeLogin
@@ -174,9 +173,6 @@ Public Class BackupRestore_DALC
     Public Function UpdateDatabase(ByVal Id As Integer) As Integer
         Dim con As New ConClass(DatabaseSetup.DBOrganisation)
         Dim cmd As OleDb.OleDbCommand
-        Dim ds As New DataSet
-        Dim mdl_Quarrystring As New ArrayList
-        Dim mdl_Tablename As New ArrayList
         Dim mdl_Result As Integer = 0
         Try
             If con.Open() Then

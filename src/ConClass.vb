@@ -218,7 +218,6 @@ Public Class ConClass
 	'For setting the Connection into the Hash Table
 	Private Shared Function SetGlobalConnection(ByVal conString As String, ByVal DatabaseName As String) As Boolean
 		Dim Success As Boolean = False
-		Dim OldConstr As String = Nothing
 		Try
 			' A string is stored only after a test open succeeds. A name already present keeps
 			' its old string and still returns True. Failures return False without recording

@@ -124,7 +124,6 @@ Public Class DatabaseSetup
         ' targets Id = 0.
         Dim Result As Boolean = True
         Dim ChrQUpdate As New StringBuilder()
-        Dim ChrQValue As New StringBuilder()
         Dim Cnt, Id As Integer
         Dim WEx As BrasatiaException.BrasatiaException = BrasatiaException.BrasatiaException.getObject()
         Dim tmpObj As Object

@@ -223,7 +223,7 @@ last:
     ''' </summary>
     Private Function InsertTable(ByVal objEntity As Entity_BaseClass, ByRef con As ConClass, ByVal TableName As String) As Integer
 
-        Dim cmd = New OleDbCommand(), IsInserted As Boolean, ID As Integer = 0
+        Dim cmd = New OleDbCommand(), ID As Integer = 0
         If DatabaseSetup.GetInsertQuery(objEntity, cmd, TableName) Then
 
             If con.ExecuteNonQuery(cmd) > 0 Then
@@ -477,7 +477,7 @@ last:
         Dim Telephone As Telephone
         Dim alist_Notification As IEnumerator
         Dim ApplicableServicesID As Integer
-        Dim EachAppliaceNotification As ExemptionNotificationNo, EachApplianceNotification As ExemptionNotificationNo
+        Dim EachAppliaceNotification As ExemptionNotificationNo
 
         Try
             webex = webexecption

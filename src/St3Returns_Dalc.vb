@@ -730,7 +730,6 @@ Public Class St3Returns_Dalc
         Dim ds As New DataSet
         Dim list As New ArrayList
         Dim list1 As New ArrayList
-        Dim Revice_Informationdata_Change As Boolean = False
         Dim MaxRevised_SR As Integer = IsLatest
         Dim RevisedRev_ID As Integer = ReviseID
         Dim RevisedRev_sr As Integer = ReviseSr
@@ -835,7 +834,6 @@ Public Class St3Returns_Dalc
         Dim ds As New DataSet
         Dim list As New ArrayList
         Dim list1 As New ArrayList
-        Dim Revice_Informationdata_Change As Boolean = False
         Dim MaxRevised_SR As Integer = IsLatest
         Dim RevisedRev_ID As Integer = ReviseID
         Dim RevisedRev_sr As Integer = ReviseSr
