@@ -13,9 +13,9 @@ Imports Entity
 
         Dim cmd As OleDbCommand
         Dim cnclass_obj As New ConClass(DatabaseSetup.DBOrganisation)
-        Dim objLogin As Entity.AsseesseeLogin
+        Dim objAssesseeLogin As Entity.AsseesseeLogin
         Dim objAssessee As Entity.Assessee
-        Dim objLoginID As Entity.Login
+        Dim objLogin As Entity.Login
 
         Dim RetVal As Boolean = True
 
@@ -32,17 +32,17 @@ Imports Entity
                         If cnclass_obj.ExecuteNonQuery(cmd) > 0 Then
                             Dim NewAssesseeCode As Integer = DatabaseSetup.GetNewInsertedID(cnclass_obj, "Assessee")
                             If NewAssesseeCode > 0 Then
-                                objLoginID = alist_Assessee(1)
+                                objLogin = alist_Assessee(1)
                                 cmd = New OleDbCommand
-                                If DatabaseSetup.GetInsertQuery(objLoginID, cmd, "Login") Then
+                                If DatabaseSetup.GetInsertQuery(objLogin, cmd, "Login") Then
                                     If cnclass_obj.ExecuteNonQuery(cmd) > 0 Then
                                         Dim mNewLoginID As Integer = DatabaseSetup.GetNewInsertedID(cnclass_obj, "Login")
                                         If mNewLoginID > 0 Then
-                                            objLogin = alist_Assessee(2)
-                                            objLogin.AssesseeID = NewAssesseeCode
-                                            objLogin.LoginID = mNewLoginID
+                                            objAssesseeLogin = alist_Assessee(2)
+                                            objAssesseeLogin.AssesseeID = NewAssesseeCode
+                                            objAssesseeLogin.LoginID = mNewLoginID
                                             cmd = New OleDbCommand
-                                            If DatabaseSetup.GetInsertQuery(objLogin, cmd, "AsseesseeLogin") Then
+                                            If DatabaseSetup.GetInsertQuery(objAssesseeLogin, cmd, "AsseesseeLogin") Then
                                                 If cnclass_obj.ExecuteNonQuery(cmd) > 0 Then
                                                     Dim CompDatabase As Boolean = CreateNewComp(NewAssesseeCode)
                                                     If CompDatabase = True Then

@@ -59,11 +59,11 @@ Public Class BackupRestore_DALC
                      webexeption As BrasatiaException.BrasatiaException) As Integer
         Dim mdl_con As New ConClass(DatabaseSetup.DBOrganisation)
         Dim status As Boolean = True
-        Dim AsseesseeId As Integer
-        Dim AsseeseLoginId As Integer
-        Dim AssesseeID As Entity.Assessee
-        Dim LoginID As Entity.Login
-        Dim AsseeLoignId As Entity.AsseesseeLogin
+        Dim AssesseeId As Integer
+        Dim LoginId As Integer
+        Dim mdl_Assessee As Entity.Assessee
+        Dim mdl_Login As Entity.Login
+        Dim mdl_AssesseeLogin As Entity.AsseesseeLogin
 
         Dim mdl_Cmd As OleDb.OleDbCommand
         Try
@@ -71,31 +71,31 @@ Public Class BackupRestore_DALC
             webex.Message = "Failed"
             If mdl_con.Open() Then
                 If mdl_con.BeginTransaction Then
-                    AssesseeID = alist_Assessee(0)
+                    mdl_Assessee = alist_Assessee(0)
                     mdl_Cmd = New OleDb.OleDbCommand
-                    If GetInsertQuery(AssesseeID, mdl_Cmd, TableName:="Assessee") Then
+                    If GetInsertQuery(mdl_Assessee, mdl_Cmd, TableName:="Assessee") Then
 
                         If mdl_con.ExecuteNonQuery(mdl_Cmd) > 0 Then
-                            AsseesseeId = GetNewInsertedID(mdl_con, "Assessee")
-                            If AsseesseeId > 0 Then
+                            AssesseeId = GetNewInsertedID(mdl_con, "Assessee")
+                            If AssesseeId > 0 Then
                                 'Assessee Login Values
-                                LoginID = alist_Assessee(1)
+                                mdl_Login = alist_Assessee(1)
 
                                 mdl_Cmd = New OleDb.OleDbCommand
-                                If GetInsertQuery(LoginID, mdl_Cmd, TableName:="Login") Then
+                                If GetInsertQuery(mdl_Login, mdl_Cmd, TableName:="Login") Then
 
                                     If mdl_con.ExecuteNonQuery(mdl_Cmd) > 0 Then
-                                        AsseeseLoginId = GetNewInsertedID(mdl_con, "Login")
-                                        If AsseeseLoginId > 0 Then
+                                        LoginId = GetNewInsertedID(mdl_con, "Login")
+                                        If LoginId > 0 Then
                                             'AsseeLogin Values
-                                            AsseeLoignId = alist_Assessee(2)
+                                            mdl_AssesseeLogin = alist_Assessee(2)
                                             ' Both keys come from the rows just inserted in this
                                             ' transaction, and they overwrite any values the
                                             ' caller set.
-                                            AsseeLoignId.AssesseeID = AsseesseeId
-                                            AsseeLoignId.LoginID = AsseeseLoginId
+                                            mdl_AssesseeLogin.AssesseeID = AssesseeId
+                                            mdl_AssesseeLogin.LoginID = LoginId
                                             mdl_Cmd = New OleDb.OleDbCommand
-                                            If GetInsertQuery(AsseeLoignId, mdl_Cmd, TableName:="AsseesseeLogin") Then
+                                            If GetInsertQuery(mdl_AssesseeLogin, mdl_Cmd, TableName:="AsseesseeLogin") Then
                                                 If mdl_con.ExecuteNonQuery(mdl_Cmd) > 0 Then
                                                     webex.Message = "Success"
                                                 Else
@@ -138,9 +138,9 @@ Public Class BackupRestore_DALC
             mdl_con = Nothing
             mdl_Cmd = Nothing
         End Try
-        ' AsseesseeId is set as soon as the Assessee row is inserted, so a non-zero return does
+        ' AssesseeId is set as soon as the Assessee row is inserted, so a non-zero return does
         ' not by itself mean the transaction committed. Message tells that.
-        Return AsseesseeId
+        Return AssesseeId
     End Function
     Public Function GetDataAssessee() As DataSet
         Dim con As New ConClass(DatabaseSetup.DBOrganisation)

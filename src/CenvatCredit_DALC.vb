@@ -34,36 +34,36 @@ Public Class CenvatCredit_DALC
             If mdl_Con.Open() Then
                 If mdl_Con.BeginTransaction Then
 
-                    For Each asd As Entity.CenvatCredit_BillDetailS In alist_CenvatCredit
+                    For Each mdl_CenvatCredit In alist_CenvatCredit
                         ' An entry counts as failed until its detail row is saved.
                         webex.Message = "Failed"
 
                         ' Child rows go first so their ids exist before the detail row that points
                         ' at them. A zero id stops this entry at that step, and the batch with it.
-                        Partyid = InsertTable(asd.PartyMaster.Id, asd.PartyMaster, mdl_Con, "PartyMaster")
+                        Partyid = InsertTable(mdl_CenvatCredit.PartyMaster.Id, mdl_CenvatCredit.PartyMaster, mdl_Con, "PartyMaster")
                         If Partyid > 0 Then
-                            InvoiceId = InsertTable(asd.InvoiceBillId.Id, asd.InvoiceBillId, mdl_Con, "BillMaster")
+                            InvoiceId = InsertTable(mdl_CenvatCredit.InvoiceBillId.Id, mdl_CenvatCredit.InvoiceBillId, mdl_Con, "BillMaster")
                             If InvoiceId > 0 Then
-                                ExciseduID = InsertTable(asd.ExcisedutyID.ID, asd.ExcisedutyID, mdl_Con, "AllServiceData")
+                                ExciseduID = InsertTable(mdl_CenvatCredit.ExcisedutyID.ID, mdl_CenvatCredit.ExcisedutyID, mdl_Con, "AllServiceData")
                                 If ExciseduID > 0 Then
                                     ' Three rows go to AllServiceData in turn. Each id is read
                                     ' right after its own insert, before the next insert into the
                                     ' same table.
-                                    PEducessID = InsertTable(asd.PEducessId.ID, asd.PEducessId, mdl_Con, "AllServiceData")
+                                    PEducessID = InsertTable(mdl_CenvatCredit.PEducessId.ID, mdl_CenvatCredit.PEducessId, mdl_Con, "AllServiceData")
 
                                     If PEducessID > 0 Then
-                                        HSEducessID = InsertTable(asd.HSEduCessId.ID, asd.HSEduCessId, mdl_Con, "AllServiceData")
+                                        HSEducessID = InsertTable(mdl_CenvatCredit.HSEduCessId.ID, mdl_CenvatCredit.HSEduCessId, mdl_Con, "AllServiceData")
 
                                         If HSEducessID > 0 Then
                                             ' The detail row's keys are replaced with the ids just
                                             ' saved, whether those came from new inserts or from
                                             ' updates.
-                                            asd.CenvatCredit_BillDetail.PartyMasterId = Partyid
-                                            asd.CenvatCredit_BillDetail.InvoiceBillId = InvoiceId
-                                            asd.CenvatCredit_BillDetail.ExcisedutyID = ExciseduID
-                                            asd.CenvatCredit_BillDetail.PEducessId = PEducessID
-                                            asd.CenvatCredit_BillDetail.HSEduCessId = HSEducessID
-                                            If InsertTable(asd.CenvatCredit_BillDetail.Id, asd.CenvatCredit_BillDetail, _
+                                            mdl_CenvatCredit.CenvatCredit_BillDetail.PartyMasterId = Partyid
+                                            mdl_CenvatCredit.CenvatCredit_BillDetail.InvoiceBillId = InvoiceId
+                                            mdl_CenvatCredit.CenvatCredit_BillDetail.ExcisedutyID = ExciseduID
+                                            mdl_CenvatCredit.CenvatCredit_BillDetail.PEducessId = PEducessID
+                                            mdl_CenvatCredit.CenvatCredit_BillDetail.HSEduCessId = HSEducessID
+                                            If InsertTable(mdl_CenvatCredit.CenvatCredit_BillDetail.Id, mdl_CenvatCredit.CenvatCredit_BillDetail, _
                          mdl_Con, "CenvatCredit_BillDetail") = 0 Then
                                                 webex.Message = "Failed"
                                             Else

@@ -415,15 +415,15 @@ Public Class St3Returns_Dalc
     Private Function InsertTable(ByVal objEntity As Entity.Entity_BaseClass, ByRef con As ConClass, ByVal TableName As String) As Integer
 
         Dim cmd As New OleDb.OleDbCommand
-        Dim HeadID As Integer = 0
+        Dim lastInsertedID As Integer = 0
 
         If GetInsertQuery(objEntity, cmd, TableName) Then
 
             If con.ExecuteNonQuery(cmd) > 0 Then
 
-                HeadID = GetNewInsertedID(con, TableName)
+                lastInsertedID = GetNewInsertedID(con, TableName)
 
-                If HeadID = 0 Then
+                If lastInsertedID = 0 Then
                     webex.DatabaseError = "Invalid Inserted ID of " & TableName
                     webex.Message = "Failed"
                 End If
@@ -434,7 +434,7 @@ Public Class St3Returns_Dalc
 
         cmd = Nothing
 
-        Return HeadID
+        Return lastInsertedID
 
     End Function
     ''' <summary>
@@ -444,17 +444,17 @@ Public Class St3Returns_Dalc
     Private Function InsertTable1(ByVal objEntity As Entity.Entity_BaseClass, ByRef con As ConClass, ByVal TableName As String) As Integer
 
         Dim cmd As New OleDb.OleDbCommand
-        Dim HeadID As Integer = 0
+        Dim RowsInserted As Integer = 0
 
         If GetInsertQuery(objEntity, cmd, TableName) Then
 
-            HeadID = con.ExecuteNonQuery(cmd)
+            RowsInserted = con.ExecuteNonQuery(cmd)
 
         End If
 
         cmd = Nothing
 
-        Return HeadID
+        Return RowsInserted
 
     End Function
     ''' <summary>

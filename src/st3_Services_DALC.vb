@@ -125,12 +125,12 @@ Public Class St3_Services_DALC
     ''' </summary>
     Private Function InsertTable1(ByVal objEntity As Entity.Entity_BaseClass, ByRef con As ConClass, ByVal TableName As String) As Integer
         Dim cmd As New OleDb.OleDbCommand
-        Dim LastInsertId As Integer
+        Dim RowsInserted As Integer
         If DatabaseSetup.GetInsertQuery(objEntity, cmd, TableName) = True Then
-            LastInsertId = con.ExecuteNonQuery(cmd)
+            RowsInserted = con.ExecuteNonQuery(cmd)
         End If
         cmd = Nothing
-        Return LastInsertId
+        Return RowsInserted
     End Function
     ''' <summary>
     ''' Every item must update at least one row or the whole batch rolls back, as does an empty
