@@ -42,8 +42,8 @@ Public Class St3Returns_Dalc
         Dim Document_Details As Entity.Document_Details
         Dim Success As Boolean = True
         Dim i As Short = 0
-        Dim list As New ArrayList
-        Dim list1 As New ArrayList
+        Dim alistQuery As New ArrayList
+        Dim alistTable As New ArrayList
         Dim ChallanID As String = ""
         Dim AssID As String = ""
         Dim DocID As String = ""
@@ -189,17 +189,17 @@ Public Class St3Returns_Dalc
 
                     ' These queries gather the ids of the challans, memorandum and documents that
                     ' belong to the revision being replaced.
-                    list.Add("Select Id From AdvPayment_ChallanDetail Where  AllServiceDataID in (Select ID From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " ) And  RevisedId = " & ReviseID & " and RevisedSr = " & RevisedSr)
-                    list1.Add("AdvPayment_ChallanDetail")
+                    alistQuery.Add("Select Id From AdvPayment_ChallanDetail Where  AllServiceDataID in (Select ID From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " ) And  RevisedId = " & ReviseID & " and RevisedSr = " & RevisedSr)
+                    alistTable.Add("AdvPayment_ChallanDetail")
 
-                    list.Add("Select ID From Assessment_MEMORANDUM Where  AssesseeForFyearID = " & AssesseeForFyearID & " and FlagC1= '" & MonthPeriod(Period) & "' and RevisedId = " & ReviseID & " and RevisedSr = " & RevisedSr)
-                    list1.Add("Assessment_MEMORANDUM")
+                    alistQuery.Add("Select ID From Assessment_MEMORANDUM Where  AssesseeForFyearID = " & AssesseeForFyearID & " and FlagC1= '" & MonthPeriod(Period) & "' and RevisedId = " & ReviseID & " and RevisedSr = " & RevisedSr)
+                    alistTable.Add("Assessment_MEMORANDUM")
 
-                    list.Add("Select Id  From Document_Details Where DelFlag = 0 And Pay_Month in ( " & Period & " ) And  AssesseeForFyearID = " & AssesseeForFyearID & " And RevisedId = " & ReviseID & " and RevisedSr = " & RevisedSr)
-                    list1.Add("Document_Details")
+                    alistQuery.Add("Select Id  From Document_Details Where DelFlag = 0 And Pay_Month in ( " & Period & " ) And  AssesseeForFyearID = " & AssesseeForFyearID & " And RevisedId = " & ReviseID & " and RevisedSr = " & RevisedSr)
+                    alistTable.Add("Document_Details")
 
                     cmd.CommandType = CommandType.Text
-                    Dim ds As DataSet = con.GetDataSet(cmd, list, list1)
+                    Dim ds As DataSet = con.GetDataSet(cmd, alistQuery, alistTable)
 
                     If Not ds Is Nothing Then
 
@@ -728,8 +728,8 @@ Public Class St3Returns_Dalc
         Dim con As New ConClass(mdl_dbname)
         Dim cmd As OleDb.OleDbCommand
         Dim ds As New DataSet
-        Dim list As New ArrayList
-        Dim list1 As New ArrayList
+        Dim alistQuery As New ArrayList
+        Dim alistTable As New ArrayList
         Dim MaxRevised_SR As Integer = IsLatest
         Dim RevisedRev_ID As Integer = ReviseID
         Dim RevisedRev_sr As Integer = ReviseSr
@@ -772,40 +772,40 @@ Public Class St3Returns_Dalc
                 cmd = New OleDb.OleDbCommand
                 ' IsLatest filters only the return tables. The challan queries use MaxRevised_SR
                 ' instead.
-                list.Add("Select ID , AllHeadsID , Amount , MonthId , ReturnType , RevisedId , RevisedSr , IsLatest  From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " And RevisedId = " & ReviseID & " and RevisedSr= " & ReviseSr & " And IsLatest = " & IsLatest)
-                list1.Add("AllServiceData")
+                alistQuery.Add("Select ID , AllHeadsID , Amount , MonthId , ReturnType , RevisedId , RevisedSr , IsLatest  From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " And RevisedId = " & ReviseID & " and RevisedSr= " & ReviseSr & " And IsLatest = " & IsLatest)
+                alistTable.Add("AllServiceData")
 
-                list.Add("Select ID , ServiceID , isServiceProvider , isServiceReceiver,IsAbatementClaimed    From ApplicableServices Where  AssesseeForFyearID = " & AssesseeForFyearID)
-                list1.Add("ApplicableServices")
+                alistQuery.Add("Select ID , ServiceID , isServiceProvider , isServiceReceiver,IsAbatementClaimed    From ApplicableServices Where  AssesseeForFyearID = " & AssesseeForFyearID)
+                alistTable.Add("ApplicableServices")
 
-                list.Add("Select ID , AssesseeForFyearID , IsApplicable , Auth_Name,Place,Fil_Date,StrpName,Strp_IdNo  From Assessment_MEMORANDUM Where  AssesseeForFyearID = " & AssesseeForFyearID & " and FlagC1= '" & MonthPeriod(Period) & "' and RevisedId = " & ReviseID & " and RevisedSr= " & ReviseSr & " And IsLatest = " & IsLatest)
-                list1.Add("Assessment_MEMORANDUM")
+                alistQuery.Add("Select ID , AssesseeForFyearID , IsApplicable , Auth_Name,Place,Fil_Date,StrpName,Strp_IdNo  From Assessment_MEMORANDUM Where  AssesseeForFyearID = " & AssesseeForFyearID & " and FlagC1= '" & MonthPeriod(Period) & "' and RevisedId = " & ReviseID & " and RevisedSr= " & ReviseSr & " And IsLatest = " & IsLatest)
+                alistTable.Add("Assessment_MEMORANDUM")
 
-                list.Add("Select Id , AllServiceDataID , ChallanNo , ChallanDate ,BSRCode ,delFlag  From AdvPayment_ChallanDetail Where  AllServiceDataID in (Select ID From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " ) And  RevisedId = " & ReviseID & " and RevisedSr = " & ReviseSr & " And IsLatest = " & IsLatest)
-                list1.Add("AdvPayment_ChallanDetail")
+                alistQuery.Add("Select Id , AllServiceDataID , ChallanNo , ChallanDate ,BSRCode ,delFlag  From AdvPayment_ChallanDetail Where  AllServiceDataID in (Select ID From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " ) And  RevisedId = " & ReviseID & " and RevisedSr = " & ReviseSr & " And IsLatest = " & IsLatest)
+                alistTable.Add("AdvPayment_ChallanDetail")
 
-                list.Add("Select Id , AssesseeForFyearID , PaymentTypeID , Pay_Month ,DocumentNo ,DocumentDate  From Document_Details Where DelFlag = 0 And Pay_Month in ( " & Period & " ) And  AssesseeForFyearID = " & AssesseeForFyearID & " And RevisedId = " & ReviseID & " and RevisedSr = " & ReviseSr & " And IsLatest = " & IsLatest & " order by Pay_Month")
-                list1.Add("Document_Details")
+                alistQuery.Add("Select Id , AssesseeForFyearID , PaymentTypeID , Pay_Month ,DocumentNo ,DocumentDate  From Document_Details Where DelFlag = 0 And Pay_Month in ( " & Period & " ) And  AssesseeForFyearID = " & AssesseeForFyearID & " And RevisedId = " & ReviseID & " and RevisedSr = " & ReviseSr & " And IsLatest = " & IsLatest & " order by Pay_Month")
+                alistTable.Add("Document_Details")
 
-                list.Add("Select ID , Name  From AuthPersonDetail Where Id  = " & AssesseeForFyearID)
-                list1.Add("AuthPersonDetail")
+                alistQuery.Add("Select ID , Name  From AuthPersonDetail Where Id  = " & AssesseeForFyearID)
+                alistTable.Add("AuthPersonDetail")
 
-                list.Add("Select ID,City From Address Where Id in ( Select AddressID From AssesseeSTCAddress Where AssesseeSTCDetailID =" & AssesseeForFyearID & " )")
-                list1.Add("Address")
+                alistQuery.Add("Select ID,City From Address Where Id in ( Select AddressID From AssesseeSTCAddress Where AssesseeSTCDetailID =" & AssesseeForFyearID & " )")
+                alistTable.Add("Address")
 
-                list.Add("SELECT Challan.Id  As ChallanId, Challan.ApplicableServicesID , Challan.ServiceType , Challan.Challan_No , BsrCode , Challan.challan_date ,Month_QrtId , Challan_PaymentDetail.Id  As PaymentDetailID ,cheque_No ,Cheque_Date , DrawnOn ,  ApplicableServices.ServiceID , ServiceTax , Edu_Cess , Higher_Edu_Cess , ServiceTax_Interest , Cess_Interest , Challan_PayModeId , Challan_TaxDetail.Id as TaxDetailId FROM (((Challan Left Join BankMaster On Challan.BSRCodeId = BankMaster.Id )  Left Join ApplicableServices On Challan.ApplicableServicesID = ApplicableServices.ID )LEFT JOIN Challan_PaymentDetail ON Challan.Id = Challan_PaymentDetail.ChallanId) LEFT JOIN Challan_TaxDetail ON Challan.Id = Challan_TaxDetail.ChallanId WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & RevisedRev_ID & " And  Challan.RevisedSr =  " & RevisedRev_sr & " And Challan.IsLatest = " & MaxRevised_SR)
-                list1.Add("Challan")
+                alistQuery.Add("SELECT Challan.Id  As ChallanId, Challan.ApplicableServicesID , Challan.ServiceType , Challan.Challan_No , BsrCode , Challan.challan_date ,Month_QrtId , Challan_PaymentDetail.Id  As PaymentDetailID ,cheque_No ,Cheque_Date , DrawnOn ,  ApplicableServices.ServiceID , ServiceTax , Edu_Cess , Higher_Edu_Cess , ServiceTax_Interest , Cess_Interest , Challan_PayModeId , Challan_TaxDetail.Id as TaxDetailId FROM (((Challan Left Join BankMaster On Challan.BSRCodeId = BankMaster.Id )  Left Join ApplicableServices On Challan.ApplicableServicesID = ApplicableServices.ID )LEFT JOIN Challan_PaymentDetail ON Challan.Id = Challan_PaymentDetail.ChallanId) LEFT JOIN Challan_TaxDetail ON Challan.Id = Challan_TaxDetail.ChallanId WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & RevisedRev_ID & " And  Challan.RevisedSr =  " & RevisedRev_sr & " And Challan.IsLatest = " & MaxRevised_SR)
+                alistTable.Add("Challan")
 
-                list.Add("Select Challan_OtherExpense.Id, Other_Amt ,AllHeadID ,ChallanId ,Remarks , Month_QrtId  From Challan Left Join Challan_OtherExpense On Challan.ID = Challan_OtherExpense.ChallanId Where ChallanId in (Select Id From Challan WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & RevisedRev_ID & " And  Challan.RevisedSr =  " & RevisedRev_sr & " And Challan.IsLatest = " & MaxRevised_SR & ")")
-                list1.Add("Challan_OtherExpense")
+                alistQuery.Add("Select Challan_OtherExpense.Id, Other_Amt ,AllHeadID ,ChallanId ,Remarks , Month_QrtId  From Challan Left Join Challan_OtherExpense On Challan.ID = Challan_OtherExpense.ChallanId Where ChallanId in (Select Id From Challan WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & RevisedRev_ID & " And  Challan.RevisedSr =  " & RevisedRev_sr & " And Challan.IsLatest = " & MaxRevised_SR & ")")
+                alistTable.Add("Challan_OtherExpense")
 
-                list.Add("Select Id , BsrCode From BankMaster Where delflag = 0")
-                list1.Add("BankMaster")
+                alistQuery.Add("Select Id , BsrCode From BankMaster Where delflag = 0")
+                alistTable.Add("BankMaster")
 
                 cmd.CommandType = CommandType.Text
-                ' Each query in list fills the table named at the same position in list1, so the
-                ' two lists must grow together.
-                ds = con.GetDataSet(cmd, list, list1)
+                ' Each query in alistQuery fills the table named at the same position in
+                ' alistTable, so the two lists must grow together.
+                ds = con.GetDataSet(cmd, alistQuery, alistTable)
 
             End If
 
@@ -832,8 +832,8 @@ Public Class St3Returns_Dalc
         Dim con As New ConClass(mdl_dbname)
         Dim cmd As OleDb.OleDbCommand
         Dim ds As New DataSet
-        Dim list As New ArrayList
-        Dim list1 As New ArrayList
+        Dim alistQuery As New ArrayList
+        Dim alistTable As New ArrayList
         Dim MaxRevised_SR As Integer = IsLatest
         Dim RevisedRev_ID As Integer = ReviseID
         Dim RevisedRev_sr As Integer = ReviseSr
@@ -870,15 +870,15 @@ Public Class St3Returns_Dalc
 
                 cmd = New OleDb.OleDbCommand
 
-                list.Add("SELECT Challan.Id  As ChallanId, Challan.ApplicableServicesID , Challan.ServiceType , Challan.Challan_No , BsrCode , Challan.challan_date ,Month_QrtId , Challan_PaymentDetail.Id  As PaymentDetailID ,cheque_No ,Cheque_Date , DrawnOn ,  ApplicableServices.ServiceID , ServiceTax , Edu_Cess , Higher_Edu_Cess , ServiceTax_Interest , Cess_Interest , Challan_PayModeId , Challan_TaxDetail.Id as TaxDetailId FROM (((Challan Left Join BankMaster On Challan.BSRCodeId = BankMaster.Id )  Left Join ApplicableServices On Challan.ApplicableServicesID = ApplicableServices.ID )LEFT JOIN Challan_PaymentDetail ON Challan.Id = Challan_PaymentDetail.ChallanId) LEFT JOIN Challan_TaxDetail ON Challan.Id = Challan_TaxDetail.ChallanId WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & RevisedRev_ID & " And  Challan.RevisedSr =  " & RevisedRev_sr & " And Challan.IsLatest = " & MaxRevised_SR)
-                list1.Add("Challan")
+                alistQuery.Add("SELECT Challan.Id  As ChallanId, Challan.ApplicableServicesID , Challan.ServiceType , Challan.Challan_No , BsrCode , Challan.challan_date ,Month_QrtId , Challan_PaymentDetail.Id  As PaymentDetailID ,cheque_No ,Cheque_Date , DrawnOn ,  ApplicableServices.ServiceID , ServiceTax , Edu_Cess , Higher_Edu_Cess , ServiceTax_Interest , Cess_Interest , Challan_PayModeId , Challan_TaxDetail.Id as TaxDetailId FROM (((Challan Left Join BankMaster On Challan.BSRCodeId = BankMaster.Id )  Left Join ApplicableServices On Challan.ApplicableServicesID = ApplicableServices.ID )LEFT JOIN Challan_PaymentDetail ON Challan.Id = Challan_PaymentDetail.ChallanId) LEFT JOIN Challan_TaxDetail ON Challan.Id = Challan_TaxDetail.ChallanId WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & RevisedRev_ID & " And  Challan.RevisedSr =  " & RevisedRev_sr & " And Challan.IsLatest = " & MaxRevised_SR)
+                alistTable.Add("Challan")
 
-                list.Add("Select Challan_OtherExpense.Id, Other_Amt ,AllHeadID ,ChallanId ,Remarks , Month_QrtId  From Challan Left Join Challan_OtherExpense On Challan.ID = Challan_OtherExpense.ChallanId Where ChallanId in (Select Id From Challan WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & RevisedRev_ID & " And  Challan.RevisedSr =  " & RevisedRev_sr & " And Challan.IsLatest = " & MaxRevised_SR & ")")
-                list1.Add("Challan_OtherExpense")
+                alistQuery.Add("Select Challan_OtherExpense.Id, Other_Amt ,AllHeadID ,ChallanId ,Remarks , Month_QrtId  From Challan Left Join Challan_OtherExpense On Challan.ID = Challan_OtherExpense.ChallanId Where ChallanId in (Select Id From Challan WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & RevisedRev_ID & " And  Challan.RevisedSr =  " & RevisedRev_sr & " And Challan.IsLatest = " & MaxRevised_SR & ")")
+                alistTable.Add("Challan_OtherExpense")
 
 
                 cmd.CommandType = CommandType.Text
-                ds = con.GetDataSet(cmd, list, list1)
+                ds = con.GetDataSet(cmd, alistQuery, alistTable)
 
             End If
 
@@ -898,8 +898,8 @@ Public Class St3Returns_Dalc
         Dim con As New ConClass(mdl_dbname)
         Dim cmd As OleDb.OleDbCommand
         Dim ds As New DataSet
-        Dim list As New ArrayList
-        Dim list1 As New ArrayList
+        Dim alistQuery As New ArrayList
+        Dim alistTable As New ArrayList
 
         Try
 
@@ -907,11 +907,11 @@ Public Class St3Returns_Dalc
 
                 cmd = New OleDb.OleDbCommand
 
-                list.Add("Select ID , ServiceID , isServiceProvider , isServiceReceiver    From ApplicableServices Where  AssesseeForFyearID = " & AssesseeForFyearID)
-                list1.Add("ApplicableServices")
+                alistQuery.Add("Select ID , ServiceID , isServiceProvider , isServiceReceiver    From ApplicableServices Where  AssesseeForFyearID = " & AssesseeForFyearID)
+                alistTable.Add("ApplicableServices")
 
 
-                ds = con.GetDataSet(cmd, list, list1)
+                ds = con.GetDataSet(cmd, alistQuery, alistTable)
 
             End If
 
@@ -933,8 +933,8 @@ Public Class St3Returns_Dalc
         Dim con As New ConClass(mdl_dbname)
         Dim cmd As OleDb.OleDbCommand
         Dim ds As New DataSet
-        Dim list As New ArrayList
-        Dim list1 As New ArrayList
+        Dim alistQuery As New ArrayList
+        Dim alistTable As New ArrayList
 
         Period = SafeIdList(Period)
 
@@ -944,42 +944,42 @@ Public Class St3Returns_Dalc
 
                 cmd = New OleDb.OleDbCommand
 
-                list.Add("Select ID , LTU_CITY , PREMISES_CODE , Is_LARGE_TAXPAYER , STC_NUMBER , IsInputServiceDistributor From AssesseeSTCDetail Where Id in ( select AssesseeSTCDetailID from AssesseeForFyear Where  Id = " & AssesseeForFyearID & ")")
-                list1.Add("AssesseeSTCDetail")
+                alistQuery.Add("Select ID , LTU_CITY , PREMISES_CODE , Is_LARGE_TAXPAYER , STC_NUMBER , IsInputServiceDistributor From AssesseeSTCDetail Where Id in ( select AssesseeSTCDetailID from AssesseeForFyear Where  Id = " & AssesseeForFyearID & ")")
+                alistTable.Add("AssesseeSTCDetail")
 
-                list.Add("Select ID , ServiceID , AssesseeForFyearID , isServiceProvider , isServiceReceiver , isServiceToBeProvided , isBENEFIT_EXEMPTION_NOTIFICATION , NOTIFICATION_NUMBER , NOTIFICATION_SNO , isPROVISIONALLY_ASSESSED , PA_ORDER_NO  ,IsAbatementClaimed From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID)
-                list1.Add("ApplicableServices")
+                alistQuery.Add("Select ID , ServiceID , AssesseeForFyearID , isServiceProvider , isServiceReceiver , isServiceToBeProvided , isBENEFIT_EXEMPTION_NOTIFICATION , NOTIFICATION_NUMBER , NOTIFICATION_SNO , isPROVISIONALLY_ASSESSED , PA_ORDER_NO  ,IsAbatementClaimed From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID)
+                alistTable.Add("ApplicableServices")
 
-                list.Add("Select ID , ApplicableServicesID , NotifcationNo , NotifcationYear From ExemptionNotificationNo Where DelFlag = 0 and ApplicableServicesID in ( Select ID From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ")")
-                list1.Add("ExemptionNotificationNo")
+                alistQuery.Add("Select ID , ApplicableServicesID , NotifcationNo , NotifcationYear From ExemptionNotificationNo Where DelFlag = 0 and ApplicableServicesID in ( Select ID From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ")")
+                alistTable.Add("ExemptionNotificationNo")
 
 
                 ' AllHeadsData rows from every revision up to the given one come newest RevisedSr
                 ' first. The first row met for a head is its most recent value at or below
                 ' ReviseSr.
-                list.Add("Select ID , ApplicableServicesID , AllHeadsID , Amount , MonthId ,ServiceType From AllHeadsData Where MonthId in ( " & Period & " ) And delFlag = 0 And ApplicableServicesID in ( Select ID From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And RevisedId <=" & ReviseId & " And RevisedSr <=" & ReviseSr & " order by RevisedSr desc")
-                list1.Add("AllHeadsData")
+                alistQuery.Add("Select ID , ApplicableServicesID , AllHeadsID , Amount , MonthId ,ServiceType From AllHeadsData Where MonthId in ( " & Period & " ) And delFlag = 0 And ApplicableServicesID in ( Select ID From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And RevisedId <=" & ReviseId & " And RevisedSr <=" & ReviseSr & " order by RevisedSr desc")
+                alistTable.Add("AllHeadsData")
 
-                list.Add("Select Id , AllServiceDataID , ChallanNo , ChallanDate ,BSRCode ,delFlag  From AdvPayment_ChallanDetail Where  AllServiceDataID in (Select ID From AllServiceData Where  MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " )And  RevisedId = " & ReviseId & " and RevisedSr = " & ReviseSr)
-                list1.Add("AdvPayment_ChallanDetail")
+                alistQuery.Add("Select Id , AllServiceDataID , ChallanNo , ChallanDate ,BSRCode ,delFlag  From AdvPayment_ChallanDetail Where  AllServiceDataID in (Select ID From AllServiceData Where  MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " )And  RevisedId = " & ReviseId & " and RevisedSr = " & ReviseSr)
+                alistTable.Add("AdvPayment_ChallanDetail")
 
-                list.Add("Select ID , AllHeadsID , Amount , MonthId  From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " And RevisedId = " & ReviseId & " and RevisedSr= " & ReviseSr)
-                list1.Add("AllServiceData")
+                alistQuery.Add("Select ID , AllHeadsID , Amount , MonthId  From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " And RevisedId = " & ReviseId & " and RevisedSr= " & ReviseSr)
+                alistTable.Add("AllServiceData")
 
-                list.Add("Select ID , AssesseeForFyearID , IsApplicable , Auth_Name,Place,Fil_Date,StrpName,Strp_IdNo  From Assessment_MEMORANDUM Where  AssesseeForFyearID = " & AssesseeForFyearID & " and FlagC1= '" & MonthPeriod(Period) & "' and RevisedId = " & ReviseId & " and RevisedSr= " & ReviseSr)
-                list1.Add("Assessment_MEMORANDUM")
+                alistQuery.Add("Select ID , AssesseeForFyearID , IsApplicable , Auth_Name,Place,Fil_Date,StrpName,Strp_IdNo  From Assessment_MEMORANDUM Where  AssesseeForFyearID = " & AssesseeForFyearID & " and FlagC1= '" & MonthPeriod(Period) & "' and RevisedId = " & ReviseId & " and RevisedSr= " & ReviseSr)
+                alistTable.Add("Assessment_MEMORANDUM")
 
-                list.Add("Select Id , AssesseeForFyearID , PaymentTypeID , Pay_Month ,DocumentNo ,DocumentDate  From Document_Details Where DelFlag = 0 And Pay_Month in ( " & Period & " ) And  AssesseeForFyearID = " & AssesseeForFyearID & " and RevisedId = " & ReviseId & " and RevisedSr = " & ReviseSr & " order by Pay_Month ")
-                list1.Add("Document_Details")
+                alistQuery.Add("Select Id , AssesseeForFyearID , PaymentTypeID , Pay_Month ,DocumentNo ,DocumentDate  From Document_Details Where DelFlag = 0 And Pay_Month in ( " & Period & " ) And  AssesseeForFyearID = " & AssesseeForFyearID & " and RevisedId = " & ReviseId & " and RevisedSr = " & ReviseSr & " order by Pay_Month ")
+                alistTable.Add("Document_Details")
 
-                list.Add("SELECT Challan.Id  As ChallanId, Challan.ApplicableServicesID , Challan.ServiceType , Challan.Challan_No , BsrCode , Challan.challan_date ,Month_QrtId , Challan_PaymentDetail.Id  As PaymentDetailID ,cheque_No ,Cheque_Date , DrawnOn ,  ApplicableServices.ServiceID , ServiceTax , Edu_Cess , Higher_Edu_Cess , ServiceTax_Interest , Cess_Interest , Challan_PayModeId , Challan_TaxDetail.Id as TaxDetailId FROM (((Challan Left Join BankMaster On Challan.BSRCodeId = BankMaster.Id )  Left Join ApplicableServices On Challan.ApplicableServicesID = ApplicableServices.ID )LEFT JOIN Challan_PaymentDetail ON Challan.Id = Challan_PaymentDetail.ChallanId) LEFT JOIN Challan_TaxDetail ON Challan.Id = Challan_TaxDetail.ChallanId WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & ReviseId & " And  Challan.RevisedSr =  " & ReviseSr)
-                list1.Add("Challan")
+                alistQuery.Add("SELECT Challan.Id  As ChallanId, Challan.ApplicableServicesID , Challan.ServiceType , Challan.Challan_No , BsrCode , Challan.challan_date ,Month_QrtId , Challan_PaymentDetail.Id  As PaymentDetailID ,cheque_No ,Cheque_Date , DrawnOn ,  ApplicableServices.ServiceID , ServiceTax , Edu_Cess , Higher_Edu_Cess , ServiceTax_Interest , Cess_Interest , Challan_PayModeId , Challan_TaxDetail.Id as TaxDetailId FROM (((Challan Left Join BankMaster On Challan.BSRCodeId = BankMaster.Id )  Left Join ApplicableServices On Challan.ApplicableServicesID = ApplicableServices.ID )LEFT JOIN Challan_PaymentDetail ON Challan.Id = Challan_PaymentDetail.ChallanId) LEFT JOIN Challan_TaxDetail ON Challan.Id = Challan_TaxDetail.ChallanId WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & ReviseId & " And  Challan.RevisedSr =  " & ReviseSr)
+                alistTable.Add("Challan")
 
-                list.Add("Select Challan_OtherExpense.Id, Other_Amt ,AllHeadID ,ChallanId ,Remarks , Month_QrtId  From Challan Left Join Challan_OtherExpense On Challan.ID = Challan_OtherExpense.ChallanId Where ChallanId in (Select Id From Challan WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & ReviseId & " And  Challan.RevisedSr =  " & ReviseSr & ")")
-                list1.Add("Challan_OtherExpense")
+                alistQuery.Add("Select Challan_OtherExpense.Id, Other_Amt ,AllHeadID ,ChallanId ,Remarks , Month_QrtId  From Challan Left Join Challan_OtherExpense On Challan.ID = Challan_OtherExpense.ChallanId Where ChallanId in (Select Id From Challan WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & ReviseId & " And  Challan.RevisedSr =  " & ReviseSr & ")")
+                alistTable.Add("Challan_OtherExpense")
 
                 cmd.CommandType = CommandType.Text
-                ds = con.GetDataSet(cmd, list, list1)
+                ds = con.GetDataSet(cmd, alistQuery, alistTable)
 
             End If
 
@@ -1088,8 +1088,8 @@ Public Class St3Returns_Dalc
         Dim con As New ConClass(mdl_dbname)
         Dim cmd As OleDb.OleDbCommand
         Dim ds As New DataSet
-        Dim list As New ArrayList
-        Dim list1 As New ArrayList
+        Dim alistQuery As New ArrayList
+        Dim alistTable As New ArrayList
 
         Period = SafeIdList(Period)
 
@@ -1099,39 +1099,39 @@ Public Class St3Returns_Dalc
 
                 cmd = New OleDb.OleDbCommand
 
-                list.Add("Select ID , AllHeadsID , Amount , MonthId , ReturnType , RevisedId , RevisedSr , IsLatest   From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " and RevisedSr = " & RevisedSr & "")
-                list1.Add("AllServiceData")
+                alistQuery.Add("Select ID , AllHeadsID , Amount , MonthId , ReturnType , RevisedId , RevisedSr , IsLatest   From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " and RevisedSr = " & RevisedSr & "")
+                alistTable.Add("AllServiceData")
 
-                list.Add("Select ID , ServiceID , isServiceProvider , isServiceReceiver,IsAbatementClaimed    From ApplicableServices Where  AssesseeForFyearID = " & AssesseeForFyearID)
-                list1.Add("ApplicableServices")
+                alistQuery.Add("Select ID , ServiceID , isServiceProvider , isServiceReceiver,IsAbatementClaimed    From ApplicableServices Where  AssesseeForFyearID = " & AssesseeForFyearID)
+                alistTable.Add("ApplicableServices")
 
-                list.Add("Select ID , AssesseeForFyearID , IsApplicable , Auth_Name,Place,Fil_Date,StrpName,Strp_IdNo  From Assessment_MEMORANDUM Where  AssesseeForFyearID = " & AssesseeForFyearID & " and FlagC1= '" & MonthPeriod(Period) & "' and RevisedSr = " & RevisedSr & "")
-                list1.Add("Assessment_MEMORANDUM")
+                alistQuery.Add("Select ID , AssesseeForFyearID , IsApplicable , Auth_Name,Place,Fil_Date,StrpName,Strp_IdNo  From Assessment_MEMORANDUM Where  AssesseeForFyearID = " & AssesseeForFyearID & " and FlagC1= '" & MonthPeriod(Period) & "' and RevisedSr = " & RevisedSr & "")
+                alistTable.Add("Assessment_MEMORANDUM")
 
-                list.Add("Select Id , AllServiceDataID , ChallanNo , ChallanDate ,BSRCode ,delFlag  From AdvPayment_ChallanDetail Where  AllServiceDataID in (Select ID From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " ) and RevisedSr = " & RevisedSr & "")
-                list1.Add("AdvPayment_ChallanDetail")
+                alistQuery.Add("Select Id , AllServiceDataID , ChallanNo , ChallanDate ,BSRCode ,delFlag  From AdvPayment_ChallanDetail Where  AllServiceDataID in (Select ID From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " ) and RevisedSr = " & RevisedSr & "")
+                alistTable.Add("AdvPayment_ChallanDetail")
 
-                list.Add("Select Id , AssesseeForFyearID , PaymentTypeID , Pay_Month ,DocumentNo ,DocumentDate  From Document_Details Where DelFlag = 0 And Pay_Month in ( " & Period & " ) And  AssesseeForFyearID = " & AssesseeForFyearID & " and RevisedSr = " & RevisedSr & " order by Pay_Month")
-                list1.Add("Document_Details")
+                alistQuery.Add("Select Id , AssesseeForFyearID , PaymentTypeID , Pay_Month ,DocumentNo ,DocumentDate  From Document_Details Where DelFlag = 0 And Pay_Month in ( " & Period & " ) And  AssesseeForFyearID = " & AssesseeForFyearID & " and RevisedSr = " & RevisedSr & " order by Pay_Month")
+                alistTable.Add("Document_Details")
 
-                list.Add("Select ID , Name  From AuthPersonDetail Where Id  = " & AssesseeForFyearID)
-                list1.Add("AuthPersonDetail")
+                alistQuery.Add("Select ID , Name  From AuthPersonDetail Where Id  = " & AssesseeForFyearID)
+                alistTable.Add("AuthPersonDetail")
 
-                list.Add("Select ID,City From Address Where Id in ( Select AddressID From AssesseeSTCAddress Where AssesseeSTCDetailID =" & AssesseeForFyearID & " )")
-                list1.Add("Address")
+                alistQuery.Add("Select ID,City From Address Where Id in ( Select AddressID From AssesseeSTCAddress Where AssesseeSTCDetailID =" & AssesseeForFyearID & " )")
+                alistTable.Add("Address")
 
-                list.Add("SELECT Challan.Id  As ChallanId, Challan.ApplicableServicesID , Challan.ServiceType , Challan.Challan_No , BsrCode , Challan.challan_date ,Month_QrtId , Challan_PaymentDetail.Id  As PaymentDetailID ,cheque_No ,Cheque_Date , DrawnOn ,  ApplicableServices.ServiceID , ServiceTax , Edu_Cess , Higher_Edu_Cess , ServiceTax_Interest , Cess_Interest , Challan_PayModeId , Challan_TaxDetail.Id as TaxDetailId FROM (((Challan Left Join BankMaster On Challan.BSRCodeId = BankMaster.Id )  Left Join ApplicableServices On Challan.ApplicableServicesID = ApplicableServices.ID )LEFT JOIN Challan_PaymentDetail ON Challan.Id = Challan_PaymentDetail.ChallanId) LEFT JOIN Challan_TaxDetail ON Challan.Id = Challan_TaxDetail.ChallanId WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " )  ")
-                list1.Add("Challan")
+                alistQuery.Add("SELECT Challan.Id  As ChallanId, Challan.ApplicableServicesID , Challan.ServiceType , Challan.Challan_No , BsrCode , Challan.challan_date ,Month_QrtId , Challan_PaymentDetail.Id  As PaymentDetailID ,cheque_No ,Cheque_Date , DrawnOn ,  ApplicableServices.ServiceID , ServiceTax , Edu_Cess , Higher_Edu_Cess , ServiceTax_Interest , Cess_Interest , Challan_PayModeId , Challan_TaxDetail.Id as TaxDetailId FROM (((Challan Left Join BankMaster On Challan.BSRCodeId = BankMaster.Id )  Left Join ApplicableServices On Challan.ApplicableServicesID = ApplicableServices.ID )LEFT JOIN Challan_PaymentDetail ON Challan.Id = Challan_PaymentDetail.ChallanId) LEFT JOIN Challan_TaxDetail ON Challan.Id = Challan_TaxDetail.ChallanId WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " )  ")
+                alistTable.Add("Challan")
 
-                list.Add("Select Challan_OtherExpense.Id, Other_Amt ,AllHeadID ,ChallanId ,Remarks , Month_QrtId  From Challan Left Join Challan_OtherExpense On Challan.ID = Challan_OtherExpense.ChallanId Where ChallanId in (Select Id From Challan WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ))")
-                list1.Add("Challan_OtherExpense")
+                alistQuery.Add("Select Challan_OtherExpense.Id, Other_Amt ,AllHeadID ,ChallanId ,Remarks , Month_QrtId  From Challan Left Join Challan_OtherExpense On Challan.ID = Challan_OtherExpense.ChallanId Where ChallanId in (Select Id From Challan WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ))")
+                alistTable.Add("Challan_OtherExpense")
 
-                list.Add("Select Id , BsrCode From BankMaster Where delflag = 0")
-                list1.Add("BankMaster")
+                alistQuery.Add("Select Id , BsrCode From BankMaster Where delflag = 0")
+                alistTable.Add("BankMaster")
 
 
                 cmd.CommandType = CommandType.Text
-                ds = con.GetDataSet(cmd, list, list1)
+                ds = con.GetDataSet(cmd, alistQuery, alistTable)
 
             End If
 
@@ -1276,8 +1276,8 @@ Public Class St3Returns_Dalc
         Dim con As New ConClass(mdl_dbname)
         Dim cmd As OleDb.OleDbCommand
         Dim ds As New DataSet
-        Dim list As New ArrayList
-        Dim list1 As New ArrayList
+        Dim alistQuery As New ArrayList
+        Dim alistTable As New ArrayList
 
         Period = SafeIdList(Period)
 
@@ -1287,52 +1287,52 @@ Public Class St3Returns_Dalc
 
                 cmd = New OleDb.OleDbCommand
 
-                list.Add("Select ID,AssesseeForFyearID,AllHeadsID,Amount,MonthId  From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " And RevisedId = " & ReviseID & " and RevisedSr= " & ReviseSr)
-                list1.Add("AllServiceData")
+                alistQuery.Add("Select ID,AssesseeForFyearID,AllHeadsID,Amount,MonthId  From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " And RevisedId = " & ReviseID & " and RevisedSr= " & ReviseSr)
+                alistTable.Add("AllServiceData")
 
-                list.Add("Select Id,AssesseeForFyearID,ServiceID,isServiceProvider,isServiceReceiver,isServiceToBeProvided,isBENEFIT_EXEMPTION_NOTIFICATION,NOTIFICATION_NUMBER,NOTIFICATION_SNO,isPROVISIONALLY_ASSESSED,PA_ORDER_NO,IsAbatementClaimed From ApplicableServices Where  AssesseeForFyearID = " & AssesseeForFyearID)
-                list1.Add("ApplicableServices")
+                alistQuery.Add("Select Id,AssesseeForFyearID,ServiceID,isServiceProvider,isServiceReceiver,isServiceToBeProvided,isBENEFIT_EXEMPTION_NOTIFICATION,NOTIFICATION_NUMBER,NOTIFICATION_SNO,isPROVISIONALLY_ASSESSED,PA_ORDER_NO,IsAbatementClaimed From ApplicableServices Where  AssesseeForFyearID = " & AssesseeForFyearID)
+                alistTable.Add("ApplicableServices")
 
-                list.Add("Select ID,ApplicableServicesID,NotifcationNo,NotifcationYear  From ExemptionNotificationNo Where  ApplicableServicesID in (Select Id  From ApplicableServices Where  AssesseeForFyearID = " & AssesseeForFyearID & ")")
-                list1.Add("ExemptionNotificationNo")
+                alistQuery.Add("Select ID,ApplicableServicesID,NotifcationNo,NotifcationYear  From ExemptionNotificationNo Where  ApplicableServicesID in (Select Id  From ApplicableServices Where  AssesseeForFyearID = " & AssesseeForFyearID & ")")
+                alistTable.Add("ExemptionNotificationNo")
 
-                list.Add("Select ID , AssesseeForFyearID , IsApplicable , Auth_Name,Place,Fil_Date,StrpName,Strp_IdNo , RevisedSr From Assessment_MEMORANDUM Where  AssesseeForFyearID = " & AssesseeForFyearID & " and FlagC1= '" & MonthPeriod(Period) & "' and RevisedId = " & ReviseID & " and RevisedSr= " & ReviseSr)
-                list1.Add("Assessment_MEMORANDUM")
+                alistQuery.Add("Select ID , AssesseeForFyearID , IsApplicable , Auth_Name,Place,Fil_Date,StrpName,Strp_IdNo , RevisedSr From Assessment_MEMORANDUM Where  AssesseeForFyearID = " & AssesseeForFyearID & " and FlagC1= '" & MonthPeriod(Period) & "' and RevisedId = " & ReviseID & " and RevisedSr= " & ReviseSr)
+                alistTable.Add("Assessment_MEMORANDUM")
 
                 ' Rows come newest RevisedSr first, so the first row per head is the latest value
                 ' at or below ReviseSr.
-                list.Add("Select ID,ApplicableServicesID,AllHeadsID,Amount,MonthId,ServiceType  From AllHeadsData Where ApplicableServicesID in (Select Id from ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And MonthId in ( " & Period & " ) And RevisedId <=" & ReviseID & " And RevisedSr <=" & ReviseSr & " order by RevisedSr desc")
-                list1.Add("AllHeadsData")
+                alistQuery.Add("Select ID,ApplicableServicesID,AllHeadsID,Amount,MonthId,ServiceType  From AllHeadsData Where ApplicableServicesID in (Select Id from ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And MonthId in ( " & Period & " ) And RevisedId <=" & ReviseID & " And RevisedSr <=" & ReviseSr & " order by RevisedSr desc")
+                alistTable.Add("AllHeadsData")
 
-                list.Add("Select Id,AssesseeForFyearID,PaymentTypeID,Pay_Month,DocumentNo,DocumentDate  From Document_Details Where  Pay_Month in ( " & Period & " ) And  AssesseeForFyearID = " & AssesseeForFyearID & " and RevisedId = " & ReviseID & " and RevisedSr = " & ReviseSr & " order by Pay_Month ")
-                list1.Add("Document_Details")
+                alistQuery.Add("Select Id,AssesseeForFyearID,PaymentTypeID,Pay_Month,DocumentNo,DocumentDate  From Document_Details Where  Pay_Month in ( " & Period & " ) And  AssesseeForFyearID = " & AssesseeForFyearID & " and RevisedId = " & ReviseID & " and RevisedSr = " & ReviseSr & " order by Pay_Month ")
+                alistTable.Add("Document_Details")
 
-                list.Add("Select ChallanNo,ChallanDate,BSRCode,AllServiceDataID  From AdvPayment_ChallanDetail where AllServiceDataID in (Select ID From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " )And  RevisedId = " & ReviseID & " and RevisedSr = " & ReviseSr)
-                list1.Add("AdvPayment_ChallanDetail")
+                alistQuery.Add("Select ChallanNo,ChallanDate,BSRCode,AllServiceDataID  From AdvPayment_ChallanDetail where AllServiceDataID in (Select ID From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " )And  RevisedId = " & ReviseID & " and RevisedSr = " & ReviseSr)
+                alistTable.Add("AdvPayment_ChallanDetail")
 
-                list.Add("Select ID,Is_LARGE_TAXPAYER,PREMISES_CODE,STC_NUMBER,IsInputServiceDistributor,LTU_CITY From AssesseeSTCDetail  Where Id = " & Premiseid)
-                list1.Add("AssesseeSTCDetail")
+                alistQuery.Add("Select ID,Is_LARGE_TAXPAYER,PREMISES_CODE,STC_NUMBER,IsInputServiceDistributor,LTU_CITY From AssesseeSTCDetail  Where Id = " & Premiseid)
+                alistTable.Add("AssesseeSTCDetail")
 
-                list.Add("Select ID,HouseNo,Building,Area,City,Pin,StateId,email From Address Where Id in ( Select AddressID From AssesseeSTCAddress Where AssesseeSTCDetailID = " & Premiseid & ")")
-                list1.Add("Address")
+                alistQuery.Add("Select ID,HouseNo,Building,Area,City,Pin,StateId,email From Address Where Id in ( Select AddressID From AssesseeSTCAddress Where AssesseeSTCDetailID = " & Premiseid & ")")
+                alistTable.Add("Address")
 
-                list.Add("Select id,Name From AuthPersonDetail Where Id in ( Select AuthPersonDetailId From AssesseeSTCAuthPerson Where AssesseeSTCDetailID = " & Premiseid & ")")
-                list1.Add("AuthPersonDetail")
+                alistQuery.Add("Select id,Name From AuthPersonDetail Where Id in ( Select AuthPersonDetailId From AssesseeSTCAuthPerson Where AssesseeSTCDetailID = " & Premiseid & ")")
+                alistTable.Add("AuthPersonDetail")
 
-                list.Add("Select id,mobilenumber From Mobile Where Id in ( Select MobileID From AssesseeSTCMobile Where AssesseeSTCDetailID = " & Premiseid & ")")
-                list1.Add("Mobile")
+                alistQuery.Add("Select id,mobilenumber From Mobile Where Id in ( Select MobileID From AssesseeSTCMobile Where AssesseeSTCDetailID = " & Premiseid & ")")
+                alistTable.Add("Mobile")
 
-                list.Add("Select id,Std,phone From Telephone Where Id in ( Select TelephoneID From AssesseeSTCTelephone Where AssesseeSTCDetailID = " & Premiseid & ")")
-                list1.Add("Telephone")
+                alistQuery.Add("Select id,Std,phone From Telephone Where Id in ( Select TelephoneID From AssesseeSTCTelephone Where AssesseeSTCDetailID = " & Premiseid & ")")
+                alistTable.Add("Telephone")
 
-                list.Add("SELECT Challan.Id  As ChallanId, Challan.ApplicableServicesID , Challan.ServiceType , Challan.Challan_No , BsrCode , Challan.challan_date ,Month_QrtId , Challan_PaymentDetail.Id  As PaymentDetailID ,cheque_No ,Cheque_Date , DrawnOn ,  ApplicableServices.ServiceID , ServiceTax , Edu_Cess , Higher_Edu_Cess , ServiceTax_Interest , Cess_Interest , Challan_PayModeId , Challan_TaxDetail.Id as TaxDetailId FROM (((Challan Left Join BankMaster On Challan.BSRCodeId = BankMaster.Id )  Left Join ApplicableServices On Challan.ApplicableServicesID = ApplicableServices.ID )LEFT JOIN Challan_PaymentDetail ON Challan.Id = Challan_PaymentDetail.ChallanId) LEFT JOIN Challan_TaxDetail ON Challan.Id = Challan_TaxDetail.ChallanId WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & ReviseID & " And  Challan.RevisedSr =  " & ReviseSr)
-                list1.Add("Challan")
+                alistQuery.Add("SELECT Challan.Id  As ChallanId, Challan.ApplicableServicesID , Challan.ServiceType , Challan.Challan_No , BsrCode , Challan.challan_date ,Month_QrtId , Challan_PaymentDetail.Id  As PaymentDetailID ,cheque_No ,Cheque_Date , DrawnOn ,  ApplicableServices.ServiceID , ServiceTax , Edu_Cess , Higher_Edu_Cess , ServiceTax_Interest , Cess_Interest , Challan_PayModeId , Challan_TaxDetail.Id as TaxDetailId FROM (((Challan Left Join BankMaster On Challan.BSRCodeId = BankMaster.Id )  Left Join ApplicableServices On Challan.ApplicableServicesID = ApplicableServices.ID )LEFT JOIN Challan_PaymentDetail ON Challan.Id = Challan_PaymentDetail.ChallanId) LEFT JOIN Challan_TaxDetail ON Challan.Id = Challan_TaxDetail.ChallanId WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & ReviseID & " And  Challan.RevisedSr =  " & ReviseSr)
+                alistTable.Add("Challan")
 
-                list.Add("Select Challan_OtherExpense.Id, Other_Amt ,AllHeadID ,ChallanId ,Remarks , Month_QrtId  From Challan Left Join Challan_OtherExpense On Challan.ID = Challan_OtherExpense.ChallanId Where ChallanId in (Select Id From Challan WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & ReviseID & " And  Challan.RevisedSr =  " & ReviseSr & ")")
-                list1.Add("Challan_OtherExpense")
+                alistQuery.Add("Select Challan_OtherExpense.Id, Other_Amt ,AllHeadID ,ChallanId ,Remarks , Month_QrtId  From Challan Left Join Challan_OtherExpense On Challan.ID = Challan_OtherExpense.ChallanId Where ChallanId in (Select Id From Challan WHERE Challan.delFlag = 0 And  Challan.ApplicableServicesID In (Select Id From ApplicableServices Where AssesseeForFyearID = " & AssesseeForFyearID & ") And Challan.Month_QrtId in ( " & Period & " ) and Challan.RevisedId = " & ReviseID & " And  Challan.RevisedSr =  " & ReviseSr & ")")
+                alistTable.Add("Challan_OtherExpense")
 
                 cmd.CommandType = CommandType.Text
-                ds = con.GetDataSet(cmd, list, list1)
+                ds = con.GetDataSet(cmd, alistQuery, alistTable)
 
             End If
 
@@ -1355,8 +1355,8 @@ Public Class St3Returns_Dalc
         Dim con As New ConClass(mdl_dbname)
         Dim cmd As OleDb.OleDbCommand
         Dim ds As New DataSet
-        Dim list As New ArrayList
-        Dim list1 As New ArrayList
+        Dim alistQuery As New ArrayList
+        Dim alistTable As New ArrayList
 
         Period = SafeIdList(Period)
 
@@ -1366,29 +1366,29 @@ Public Class St3Returns_Dalc
 
                 cmd = New OleDb.OleDbCommand
 
-                list.Add("Select ID,AssesseeForFyearID,AllHeadsID,Amount,MonthId  From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " And RevisedId = " & ReviseID & " and RevisedSr= " & ReviseSr)
-                list1.Add("AllServiceData")
+                alistQuery.Add("Select ID,AssesseeForFyearID,AllHeadsID,Amount,MonthId  From AllServiceData Where MonthId in ( " & Period & " ) And delFlag = 0 And AssesseeForFyearID = " & AssesseeForFyearID & " And RevisedId = " & ReviseID & " and RevisedSr= " & ReviseSr)
+                alistTable.Add("AllServiceData")
 
-                list.Add("Select ID , AssesseeForFyearID , IsApplicable , Auth_Name,Place,Fil_Date,StrpName,Strp_IdNo , RevisedSr From Assessment_MEMORANDUM Where  AssesseeForFyearID = " & AssesseeForFyearID & " and FlagC1= '" & MonthPeriod(Period) & "' and RevisedId = " & ReviseID & " and RevisedSr= " & ReviseSr)
-                list1.Add("Assessment_MEMORANDUM")
+                alistQuery.Add("Select ID , AssesseeForFyearID , IsApplicable , Auth_Name,Place,Fil_Date,StrpName,Strp_IdNo , RevisedSr From Assessment_MEMORANDUM Where  AssesseeForFyearID = " & AssesseeForFyearID & " and FlagC1= '" & MonthPeriod(Period) & "' and RevisedId = " & ReviseID & " and RevisedSr= " & ReviseSr)
+                alistTable.Add("Assessment_MEMORANDUM")
 
-                list.Add("Select ID,Is_LARGE_TAXPAYER,PREMISES_CODE,STC_NUMBER,IsInputServiceDistributor,LTU_CITY From AssesseeSTCDetail  Where Id = " & Premiseid)
-                list1.Add("AssesseeSTCDetail")
+                alistQuery.Add("Select ID,Is_LARGE_TAXPAYER,PREMISES_CODE,STC_NUMBER,IsInputServiceDistributor,LTU_CITY From AssesseeSTCDetail  Where Id = " & Premiseid)
+                alistTable.Add("AssesseeSTCDetail")
 
-                list.Add("Select ID,HouseNo,Building,Area,City,Pin,StateId,email From Address Where Id in ( Select AddressID From AssesseeSTCAddress Where AssesseeSTCDetailID = " & Premiseid & ")")
-                list1.Add("Address")
+                alistQuery.Add("Select ID,HouseNo,Building,Area,City,Pin,StateId,email From Address Where Id in ( Select AddressID From AssesseeSTCAddress Where AssesseeSTCDetailID = " & Premiseid & ")")
+                alistTable.Add("Address")
 
-                list.Add("Select id,Name From AuthPersonDetail Where Id in ( Select AuthPersonDetailId From AssesseeSTCAuthPerson Where AssesseeSTCDetailID = " & Premiseid & ")")
-                list1.Add("AuthPersonDetail")
+                alistQuery.Add("Select id,Name From AuthPersonDetail Where Id in ( Select AuthPersonDetailId From AssesseeSTCAuthPerson Where AssesseeSTCDetailID = " & Premiseid & ")")
+                alistTable.Add("AuthPersonDetail")
 
-                list.Add("Select id,mobilenumber From Mobile Where Id in ( Select MobileID From AssesseeSTCMobile Where AssesseeSTCDetailID = " & Premiseid & ")")
-                list1.Add("Mobile")
+                alistQuery.Add("Select id,mobilenumber From Mobile Where Id in ( Select MobileID From AssesseeSTCMobile Where AssesseeSTCDetailID = " & Premiseid & ")")
+                alistTable.Add("Mobile")
 
-                list.Add("Select id,Std,phone From Telephone Where Id in ( Select TelephoneID From AssesseeSTCTelephone Where AssesseeSTCDetailID = " & Premiseid & ")")
-                list1.Add("Telephone")
+                alistQuery.Add("Select id,Std,phone From Telephone Where Id in ( Select TelephoneID From AssesseeSTCTelephone Where AssesseeSTCDetailID = " & Premiseid & ")")
+                alistTable.Add("Telephone")
 
                 cmd.CommandType = CommandType.Text
-                ds = con.GetDataSet(cmd, list, list1)
+                ds = con.GetDataSet(cmd, alistQuery, alistTable)
 
             End If
 
