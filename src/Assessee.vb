@@ -351,7 +351,7 @@ Imports Entity
 
     Public Function CheckOrgDatabaseExist() As Boolean
         CheckOrgDatabaseExist = False
-        If System.IO.File.Exists(DatabaseSetup.DBPath & "\Organisation.mdb") Then
+        If System.IO.File.Exists(DatabaseSetup.DBPath & "\" & DatabaseSetup.DBOrganisation) Then
             CheckOrgDatabaseExist = True
         End If
 

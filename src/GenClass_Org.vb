@@ -10,7 +10,7 @@ Public Class GenClass_Org : Implements IDisposable
     Public Sub New()
         ' The connection is registered once per instance, and GetDataConstitution opens it by the
         ' same database name.
-        ConClass.CreateAccessConnection(Application.StartupPath & "\Database", "admin", "YOUR_DB_PASSWORD", DatabaseSetup.DBOrganisation)
+        ConClass.CreateAccessConnection(DatabaseSetup.DBPath, "admin", "YOUR_DB_PASSWORD", DatabaseSetup.DBOrganisation)
     End Sub
 
     ''' <summary>
