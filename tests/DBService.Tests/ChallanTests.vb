@@ -1,4 +1,4 @@
-''' <summary>Banks and challans (J25–J35) for a premise with one service of a new taxpayer.</summary>
+''' <summary>Banks and challans for a premise with one service of a new taxpayer.</summary>
 Public Class ChallanTests
 
     Private ReadOnly F As New GetRemotClassObject

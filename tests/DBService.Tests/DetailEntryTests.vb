@@ -1,4 +1,4 @@
-''' <summary>J36–J39: detail entries, abatement claims and Cenvat credit bills of a company's service 1 (year row 1).</summary>
+''' <summary>Detail entries, abatement claims and Cenvat credit bills of a company's service 1 (year row 1).</summary>
 Public Class DetailEntryTests
 
     Private ReadOnly Facade As New GetRemotClassObject

@@ -17,7 +17,7 @@ Public Class PremiseTests
         Return s
     End Function
 
-    ' Registers a company and adds a premise to it (J16); returns the premise's Id.
+    ' Registers a company and adds a premise to it; returns the premise's Id.
     Private Function AddPremise(ByRef comp As Integer, ByVal ParamArray services() As Entity.ApplicableServices) As Integer
         comp = NewCompany(Facade)
         Assert.True(Facade.Permisses_Insert(Parts(), New ArrayList(services), comp, New BrasatiaException.BrasatiaException))

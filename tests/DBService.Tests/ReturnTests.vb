@@ -1,4 +1,4 @@
-''' <summary>J40–J47: returns, per-service heads and revisions.</summary>
+''' <summary>Returns, per-service heads and revisions.</summary>
 Public Class ReturnTests
 
     Private Const H1 As String = "4,5,6,7,8,9", H2 As String = "10,11,12,1,2,3"

@@ -7,7 +7,7 @@ Public Module TestSupport
     ''' <summary>A company number with no database file, so the job's connection does not open.</summary>
     Public Const NoCompany As Integer = -1
 
-    ''' <summary>Registers a taxpayer (J1) and returns its Id, which is also its CompId.</summary>
+    ''' <summary>Registers a taxpayer and returns its Id, which is also its CompId.</summary>
     Public Function NewCompany(ByVal facade As GetRemotClassObject) As Integer
         Dim name As String = "Test " & Guid.NewGuid.ToString
         Dim list As New ArrayList From {New Entity.Assessee With {.DisplayName = name, .ConstitutionID = 1}, New Entity.Login With {.LoginName = "admin"}, New Entity.AsseesseeLogin}
