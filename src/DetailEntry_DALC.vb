@@ -99,15 +99,13 @@ Public Class DetailEntry_DALC : Implements IDisposable
     ''' </summary>
     Private Function InsertTable(ByVal mdl_ID As Integer, ByVal objEntity As Entity.Entity_BaseClass, ByRef con As ConClass, ByVal TableName As String) As Integer
         Dim comm As New OleDb.OleDbCommand
-        Dim mdl_id_table As Integer
-        mdl_id_table = mdl_ID
-        If mdl_id_table = 0 Then
+        If mdl_ID = 0 Then
             If DatabaseSetup.GetInsertQuery(objEntity, comm, TableName) = True Then
                 If con.ExecuteNonQuery(comm) > 0 Then
                     ' The new id is read through the same connection, inside the open transaction,
                     ' so the uncommitted row can be found.
-                    mdl_id_table = DatabaseSetup.GetNewInsertedID(con, TableName)
-                    If mdl_id_table = 0 Then
+                    mdl_ID = DatabaseSetup.GetNewInsertedID(con, TableName)
+                    If mdl_ID = 0 Then
                         webex.DatabaseError = "Invalid Inserted ID of " & TableName
                         webex.Message = "Failed"
                     End If
@@ -117,14 +115,14 @@ Public Class DetailEntry_DALC : Implements IDisposable
             If DatabaseSetup.GetUpdateQuery(objEntity, comm, TableName) = True Then
                 If con.ExecuteNonQuery(comm) = 0 Then
                     webex.Message = "Failed"
-                    mdl_id_table = 0
+                    mdl_ID = 0
                 End If
             Else
-                mdl_id_table = 0
+                mdl_ID = 0
             End If
         End If
         comm = Nothing
-        Return mdl_id_table
+        Return mdl_ID
     End Function
     ''' <summary>
     ''' Returns one table named "ServiceDetail". If anything fails, the result is an empty DataSet.
@@ -246,12 +244,9 @@ Public Class DetailEntry_DALC : Implements IDisposable
     Public Function deletetable(ByVal mdl_id As Integer, ByVal con As ConClass, ByVal tableName As String) As Integer
         Dim comm As OleDb.OleDbCommand
         Dim returnval As Integer = 0
-        Dim mdlid_table As Integer
-        mdlid_table = mdl_id
         comm = New OleDb.OleDbCommand
-        comm.CommandText = ""
         comm.CommandType = CommandType.Text
-        comm.CommandText = "delete From " & tableName & " Where id =" & mdlid_table
+        comm.CommandText = "delete From " & tableName & " Where id =" & mdl_id
         If con.ExecuteNonQuery(comm) > 0 Then returnval = 1
         Return returnval
     End Function
